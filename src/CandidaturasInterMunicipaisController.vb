@@ -1,5 +1,5 @@
-Imports GalmelioDal
-Imports GalmelioMais.Core.Extensions.Data
+Imports InovarDal
+Imports InovarMais.Core.Extensions.Data
 
 ''' <summary>
 ''' For one municipality and cluster, lists applications whose out-of-municipality preference sits
@@ -8,7 +8,7 @@ Imports GalmelioMais.Core.Extensions.Data
 ''' </summary>
 Public Class CandidaturasInterMunicipaisController
 
-    Private Property Candidaturas As List(Of GalmelioSisoDal.CentralCandidaturas.CandidaturaCab)
+    Private Property Candidaturas As List(Of InovarSisoDal.CentralCandidaturas.CandidaturaCab)
     Public Property CandidaturasParaFora As List(Of CandidaturasInterMunicipais)
     Public Property CandidaturasDeFora As List(Of CandidaturasInterMunicipais)
     Dim Agrupamentos As Dictionary(Of Integer, String)
@@ -16,7 +16,7 @@ Public Class CandidaturasInterMunicipaisController
     Dim CodigoMunicipio As Integer
     Dim CodigoAgrupamento As Integer
 
-    Public Sub New(_candidaturas As List(Of GalmelioSisoDal.CentralCandidaturas.CandidaturaCab), _codigoMunicipio As Integer, _codigoAgrupamento As Integer)
+    Public Sub New(_candidaturas As List(Of InovarSisoDal.CentralCandidaturas.CandidaturaCab), _codigoMunicipio As Integer, _codigoAgrupamento As Integer)
         Me.CodigoMunicipio = _codigoMunicipio
         Me.CodigoAgrupamento = _codigoAgrupamento
 
@@ -96,14 +96,14 @@ Public Class CandidaturasInterMunicipaisController
 
     End Sub
 
-    Private Sub ProcessarLinhas(candidatura As GalmelioSisoDal.CentralCandidaturas.CandidaturaCab, linhasExtraMunicipais As List(Of GalmelioSisoDal.CentralCandidaturas.CandidaturaLinha))
+    Private Sub ProcessarLinhas(candidatura As InovarSisoDal.CentralCandidaturas.CandidaturaCab, linhasExtraMunicipais As List(Of InovarSisoDal.CentralCandidaturas.CandidaturaLinha))
 
         For Each linhaExtraMunicipal In linhasExtraMunicipais
             ProcessaEntrada(candidatura, linhaExtraMunicipal)
             ProcessaSaida(candidatura, linhaExtraMunicipal)
         Next
     End Sub
-    Private Sub ProcessaEntrada(candidatura As GalmelioSisoDal.CentralCandidaturas.CandidaturaCab, linhaExtraMunicipal As GalmelioSisoDal.CentralCandidaturas.CandidaturaLinha)
+    Private Sub ProcessaEntrada(candidatura As InovarSisoDal.CentralCandidaturas.CandidaturaCab, linhaExtraMunicipal As InovarSisoDal.CentralCandidaturas.CandidaturaLinha)
         ' Only the adjacent preference counts. Outside at rank 2 with this cluster at rank 3 is
         ' listed here; this cluster at rank 4 is not.
         Dim linhaInferior = candidatura.LinhasCandidatura.Find(Function(x) x.OrdemPreferencia = linhaExtraMunicipal.OrdemPreferencia + 1)
@@ -117,7 +117,7 @@ Public Class CandidaturasInterMunicipaisController
         End If
     End Sub
 
-    Private Sub ProcessaSaida(candidatura As GalmelioSisoDal.CentralCandidaturas.CandidaturaCab, linhaExtraMunicipal As GalmelioSisoDal.CentralCandidaturas.CandidaturaLinha)
+    Private Sub ProcessaSaida(candidatura As InovarSisoDal.CentralCandidaturas.CandidaturaCab, linhaExtraMunicipal As InovarSisoDal.CentralCandidaturas.CandidaturaLinha)
         ' The preference ranked just before the outside one must be in this cluster. A line with
         ' this cluster on both sides ends up in both lists.
         Dim linhaSuperior = candidatura.LinhasCandidatura.Find(Function(x) x.OrdemPreferencia = linhaExtraMunicipal.OrdemPreferencia - 1)
@@ -131,7 +131,7 @@ Public Class CandidaturasInterMunicipaisController
         End If
     End Sub
 
-    Private Function CriaObjecto(candidatura As GalmelioSisoDal.CentralCandidaturas.CandidaturaCab, linha As GalmelioSisoDal.CentralCandidaturas.CandidaturaLinha)
+    Private Function CriaObjecto(candidatura As InovarSisoDal.CentralCandidaturas.CandidaturaCab, linha As InovarSisoDal.CentralCandidaturas.CandidaturaLinha)
 
         Dim inter As New CandidaturasInterMunicipais
         inter.NomeAluno = candidatura.NomeAluno

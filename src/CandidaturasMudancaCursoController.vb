@@ -1,6 +1,6 @@
-Imports GalmelioDal
-Imports GalmelioDal.DALENSINOBASICO
-Imports GalmelioServices.GLOBAL_
+Imports InovarDal
+Imports InovarDal.DALENSINOBASICO
+Imports InovarServices.GLOBAL_
 
 ''' <summary>
 ''' Builds a one-line course-change application for a student enrolled this year and sends it to the
@@ -8,7 +8,7 @@ Imports GalmelioServices.GLOBAL_
 ''' </summary>
 Public Class CandidaturasMudancaCursoController
 
-    Property Candidatura As GalmelioSisoDal.CentralCandidaturas.CandidaturaCab
+    Property Candidatura As InovarSisoDal.CentralCandidaturas.CandidaturaCab
 
     Private Property AnoLetivo As Integer
     Private Property CodigoMunicipio As Integer
@@ -24,22 +24,22 @@ Public Class CandidaturasMudancaCursoController
         If processo = 0 Then Return New ResultadoOperacao(False, "Número de processo em falta")
         If AnoLetivo = 0 Then Return New ResultadoOperacao(False, "Ano letivo em falta")
 
-        Dim ra As New GalmelioDal.DALIDENT.IdentAluno(GalmelioDal.DALIDENT.IdentAluno.Columns.NumeroProcesso, processo)
+        Dim ra As New InovarDal.DALIDENT.IdentAluno(InovarDal.DALIDENT.IdentAluno.Columns.NumeroProcesso, processo)
 
         If ra Is Nothing Then Return New ResultadoOperacao(False, "Número de processo inválido")
 
         ' Enrolment and guardian extras are read for the session's school year, not for the
         ' _anoLetivo argument.
-        Dim dtoMatriculaTurma As GalmelioServices.DTOMatriculaTurma = (New GalmelioServices.EnsinoBasico.MatriculasNovoLayoutService).DaMatriculaETurma(ra.Pk_IdentAluno, SessionHelper.AnoLetivo)
+        Dim dtoMatriculaTurma As InovarServices.DTOMatriculaTurma = (New InovarServices.EnsinoBasico.MatriculasNovoLayoutService).DaMatriculaETurma(ra.Pk_IdentAluno, SessionHelper.AnoLetivo)
         If dtoMatriculaTurma Is Nothing Then Return New ResultadoOperacao(False, "Aluno sem matrícula no ano letivo " & AnoLetivo.ToString & "/" & (AnoLetivo + 1).ToString)
 
-        Dim dtoAluno As GalmelioServices.EnsinoBasico.MatriculaService.MatriculaAlunoCurso = New GalmelioServices.EnsinoBasico.MatriculaService().GetAlunoCurso(dtoMatriculaTurma.Pk_Matricula)
+        Dim dtoAluno As InovarServices.EnsinoBasico.MatriculaService.MatriculaAlunoCurso = New InovarServices.EnsinoBasico.MatriculaService().GetAlunoCurso(dtoMatriculaTurma.Pk_Matricula)
         Dim cursoDestino As New Curso(dtoAluno.fkCurso)
 
         ' Kept so AtribuirCursoEEnviar can refuse an application for the course already attended.
         CodigoInternoCurso = cursoDestino.Codigo_Interno
         'mapear para as candidaturas
-        Candidatura = New GalmelioSisoDal.CentralCandidaturas.CandidaturaCab()
+        Candidatura = New InovarSisoDal.CentralCandidaturas.CandidaturaCab()
 
         Candidatura.PkAluno = ra.Pk_IdentAluno
         Candidatura.NumeroDeIdentificacao = CStr(ra.NFiscal)
@@ -77,12 +77,12 @@ Public Class CandidaturasMudancaCursoController
 
         'dados encarregado de educação
         Dim matricula As New Matricula(dtoMatriculaTurma.Pk_Matricula)
-        Dim dtoEE = New GalmelioServices.EnsinoBasico.MatriculaService().DaDadosEncarregadoEducacao(matricula.Fk_EncarregadoEducacao)
+        Dim dtoEE = New InovarServices.EnsinoBasico.MatriculaService().DaDadosEncarregadoEducacao(matricula.Fk_EncarregadoEducacao)
         Candidatura.NomeEncEduc = dtoEE.Nome
 
         Candidatura.DocumentoIDEncEduc = dtoEE.Nif
 
-        Dim infoEE = GalmelioServices.MatriculaQuestionarios.MatriculasDadosExtra_Service.GetRegistoDadosEE(ra.Pk_IdentAluno, SessionHelper.AnoLetivo)
+        Dim infoEE = InovarServices.MatriculaQuestionarios.MatriculasDadosExtra_Service.GetRegistoDadosEE(ra.Pk_IdentAluno, SessionHelper.AnoLetivo)
 
         Dim cp4Trabalho = DaCodigoPostal(infoEE.CodPostalTrabalho)
         If Not String.IsNullOrWhiteSpace(cp4Trabalho) Then Candidatura.CodigoPostalTrabalhoEncEduc = cp4Trabalho
@@ -121,7 +121,7 @@ Public Class CandidaturasMudancaCursoController
             Return ro
         End If
 
-        Dim linha As New GalmelioSisoDal.CentralCandidaturas.CandidaturaLinha
+        Dim linha As New InovarSisoDal.CentralCandidaturas.CandidaturaLinha
         linha.AnoCurricular = 14 'Antes do inicio escolar
         linha.AnoLetivo = Candidatura.AnoLetivo
         linha.CodigoAgrupamento = Candidatura.CodigoAgrupamentoAnoAnterior
@@ -135,7 +135,7 @@ Public Class CandidaturasMudancaCursoController
 
         Candidatura.LinhasCandidatura.Add(linha)
 
-        Dim candidaturas As New List(Of GalmelioSisoDal.CentralCandidaturas.CandidaturaCab)
+        Dim candidaturas As New List(Of InovarSisoDal.CentralCandidaturas.CandidaturaCab)
         candidaturas.Add(Candidatura)
         Dim resultadoExportacao = CentralCandidaturasService.EnviaCandidaturasV2(Candidatura.CodigoMunicipio, Candidatura.CodigoAgrupamentoMISIEnvio, candidaturas, AnoLetivo, UserName, Nothing)
 

@@ -1,4 +1,4 @@
-Imports InovarSisoDal.CentralCandidaturas, MilaLia.Core
+Imports InovarSisoDal.CentralCandidaturas, InovarMais.Core
 Imports EnsinoBasico
 Imports System.Net
 Imports InovarServices

@@ -1,19 +1,19 @@
 Imports System.Drawing
 Imports Gizmox.WebGUI.Forms
-Imports TalroZo.EnsinoBasico
-Imports MilaLia.Core.Extensions
-Imports TalroZo
-Imports TalroZo.GLOBAL_
-Imports MilaLia.Core.Web
-Imports LandaRia.EmbeddedResources
+Imports InovarServices.EnsinoBasico
+Imports InovarMais.Core.Extensions
+Imports InovarServices
+Imports InovarServices.GLOBAL_
+Imports InovarMais.Core.Web
+Imports InovarAlunos.EmbeddedResources
 
 Partial Public Class JMunicipiosFichaDeCandidatura
-    Inherits MilaLia.Core.Web.FormBase
+    Inherits InovarMais.Core.Web.FormBase
 
     Private WithEvents lblIDMatricula As Gizmox.WebGUI.Forms.Label
     Private WithEvents ckbNEEDeclarado As Gizmox.WebGUI.Forms.CheckBox
 
-    Public Property candidatura As AlvaBex.CentralCandidaturas.CandidaturaCab
+    Public Property candidatura As InovarSisoDal.CentralCandidaturas.CandidaturaCab
 
     Private Sub JMunicipiosFichaDeCandidatura_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -39,7 +39,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 
         ' A new empty application is used when none was given, so the fill methods below never
         ' read from Nothing.
-        If candidatura Is Nothing Then candidatura = New AlvaBex.CentralCandidaturas.CandidaturaCab
+        If candidatura Is Nothing Then candidatura = New InovarSisoDal.CentralCandidaturas.CandidaturaCab
 
         grpOpcoes.Enabled = False
 
@@ -278,9 +278,9 @@ Partial Public Class JMunicipiosFichaDeCandidatura
     Private Sub DestrancaFormParaEscolaAnoAnterior()
         If candidatura.CodigoAgrupamentoAnoAnterior <> SharedFunctions.GetCodAgrupamento Then Exit Sub
         Dim anoLectivo = candidatura.AnoLetivo - 1
-        Dim identAluno = New LorroTix.DALIDENT.IdentAluno(LorroTix.DALIDENT.IdentAluno.Columns.NumeroProcesso, candidatura.Processo)
+        Dim identAluno = New InovarDal.DALIDENT.IdentAluno(InovarDal.DALIDENT.IdentAluno.Columns.NumeroProcesso, candidatura.Processo)
         If identAluno.IsNew Then Exit Sub
-        Dim idMatricula As Integer = New TalroZo.EnsinoBasico.MatriculaService().DaIDMatriculaPeloAnoLectivo(identAluno.Pk_IdentAluno, anoLectivo)
+        Dim idMatricula As Integer = New InovarServices.EnsinoBasico.MatriculaService().DaIDMatriculaPeloAnoLectivo(identAluno.Pk_IdentAluno, anoLectivo)
         If idMatricula > 0 AndAlso CentralPermiteEdicao Then EditaCamposExtra = True
     End Sub
 

@@ -1,0 +1,15 @@
+#!/usr/bin/env bash
+# The start command: prepares the machine, builds, and runs the program on $DISPLAY, or under
+# Xvfb where there is none.
+source "$(dirname "$0")/setup.sh"
+
+program=src/bin/Release/net48/CentralMatriculas.exe
+if [ ! -f "$program" ]; then
+    echo "The program cannot start yet: Form1 is not in the build until every piece it needs exists."
+    exit 1
+fi
+if [ -n "${DISPLAY:-}" ]; then
+    exec mono "$program"
+else
+    exec xvfb-run -a mono "$program"
+fi

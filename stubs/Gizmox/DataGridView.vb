@@ -1,0 +1,120 @@
+' Stand-in for Visual WebGUI's grid (Gizmox.WebGUI.Forms.DataGridView and its columns, rows,
+' styles and events), on the Windows Forms grid. The grid's rows are made from a Visual WebGUI
+' row template, so they are Visual WebGUI rows; its paging members are kept as set, and the
+' desktop grid scrolls instead.
+Namespace Gizmox.WebGUI.Forms
+
+    Public Class DataGridView
+        Inherits System.Windows.Forms.DataGridView
+        Public Property CustomTemplate As String = ""
+        Public Property AllowDrag As Boolean
+        Public Property UseInternalPaging As Boolean
+        Public Property ItemsPerPage As Integer = 20
+        Public Property CurrentPage As Integer = 1
+
+        Public Shadows Event CellClick(sender As Object, e As DataGridViewCellEventArgs)
+
+        Public Sub New()
+            RowTemplate = New DataGridViewRow()
+            ' Visual WebGUI's grid holds no row for new entries in Rows: the last row is the last added.
+            AllowUserToAddRows = False
+        End Sub
+
+        Public Overloads Sub Update(redraw As Boolean)
+            Update()
+        End Sub
+
+        Protected Overrides Sub OnCellClick(e As System.Windows.Forms.DataGridViewCellEventArgs)
+            MyBase.OnCellClick(e)
+            RaiseEvent CellClick(Me, New DataGridViewCellEventArgs(e.ColumnIndex, e.RowIndex))
+        End Sub
+    End Class
+
+    Public Class DataGridViewRow
+        Inherits System.Windows.Forms.DataGridViewRow
+    End Class
+
+    Public Class DataGridViewColumn
+        Inherits System.Windows.Forms.DataGridViewColumn
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(cellTemplate As System.Windows.Forms.DataGridViewCell)
+            MyBase.New(cellTemplate)
+        End Sub
+    End Class
+
+    Public Class DataGridViewTextBoxColumn
+        Inherits DataGridViewColumn
+        Public Sub New()
+            MyBase.New(New System.Windows.Forms.DataGridViewTextBoxCell())
+        End Sub
+    End Class
+
+    Public Class DataGridViewImageColumn
+        Inherits DataGridViewColumn
+        Public Sub New()
+            MyBase.New(New System.Windows.Forms.DataGridViewImageCell())
+        End Sub
+    End Class
+
+    Public Class DataGridViewCheckBoxColumn
+        Inherits DataGridViewColumn
+        Public Sub New()
+            MyBase.New(New System.Windows.Forms.DataGridViewCheckBoxCell())
+        End Sub
+    End Class
+
+    Public Class DataGridViewCellStyle
+        Inherits System.Windows.Forms.DataGridViewCellStyle
+    End Class
+
+    Public Class DataGridViewCellEventArgs
+        Inherits System.Windows.Forms.DataGridViewCellEventArgs
+        Public Sub New(columnIndex As Integer, rowIndex As Integer)
+            MyBase.New(columnIndex, rowIndex)
+        End Sub
+    End Class
+
+    Public Enum DataGridViewContentAlignment
+        NotSet = 0
+        MiddleLeft = 16
+        MiddleCenter = 32
+        MiddleRight = 64
+    End Enum
+
+    Public Enum DataGridViewColumnHeadersHeightSizeMode
+        EnableResizing = 0
+        AutoSize = 2
+    End Enum
+
+    Public Enum DataGridViewAutoSizeColumnMode
+        NotSet = 0
+        None = 1
+        AllCells = 6
+        Fill = 16
+    End Enum
+
+    Public Enum DataGridViewAutoSizeRowsMode
+        None = 0
+        AllCells = 7
+    End Enum
+
+    Public Enum DataGridViewTriState
+        NotSet = 0
+        [True] = 1
+        [False] = 2
+    End Enum
+
+    Public Enum DataGridViewSelectionMode
+        CellSelect = 0
+        FullColumnSelect = 2
+    End Enum
+
+    Public Enum DataGridViewColumnSortMode
+        NotSortable = 0
+        Automatic = 1
+    End Enum
+
+End Namespace
