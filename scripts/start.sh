@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # The start command: prepares the machine, builds, and runs the program on $DISPLAY, or under
-# Xvfb where there is none.
+# Xvfb where there is none; the services stop when it ends.
 source "$(dirname "$0")/setup.sh"
 
 program=src/bin/Release/net48/CentralMatriculas.exe
@@ -9,7 +9,7 @@ if [ ! -f "$program" ]; then
     exit 1
 fi
 if [ -n "${DISPLAY:-}" ]; then
-    exec mono "$program"
+    mono "$program"
 else
-    exec xvfb-run -a mono "$program"
+    xvfb-run -a mono "$program"
 fi

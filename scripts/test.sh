@@ -1,5 +1,7 @@
 #!/usr/bin/env bash
-# The test command: prepares the machine, builds, and runs every test with Mono under Xvfb.
+# The test command: prepares the machine (a fresh database), builds, and runs every test with
+# Mono under Xvfb; the services stop when it ends.
+FRESH_DB=1
 source "$(dirname "$0")/setup.sh"
 
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"

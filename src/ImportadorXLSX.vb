@@ -715,7 +715,7 @@ Public Class ImportadorXLSX
             "  from Escolas_MISI" &
             "   left join Agrupamentos_MISI on Cod_Agrupamento = Agrup_ID" &
             "   order by C "
-        Return SQL.Q(BdItem.Academico, sSql)
+        Return SQL.Q(BdItem.Misi, sSql)
     End Function
 
     ''' <summary>
@@ -741,7 +741,7 @@ Public Class ImportadorXLSX
 
         ' Reads only enrolments of the central's current school year, excluding situations 2 and
         ' 3. The evaluation join is a left join, so enrolments without an evaluation still appear.
-        Dim dt = SQL.Q(BdItem.AlunosInovar, DALENSINOBASICO.DB.Select(DALENSINOBASICO.Matricula.Columns.Fk_Aluno, DALENSINOBASICO.Matricula.Columns.Fk_Nivel, DALENSINOBASICO.Turma.Columns.Fk_Escola, DALENSINOBASICO.Matricula.Columns.EscalaoAbonoFamilia, DALENSINOBASICO.Matricula.Columns.EscalaoAse, DALENSINOBASICO.Matricula.Columns.TransitaExtenso, DALENSINOBASICO.AvaliacaoMatriculaTurma.Columns.Fk_AvaliacaoMatricula).From(DALENSINOBASICO.Matricula.Schema).InnerJoin(DALENSINOBASICO.Turma.Pk_TurmaColumn, DALENSINOBASICO.Matricula.Fk_TurmaColumn).BuildSqlStatement() &
+        Dim dt = SQL.Q(BdItem.Basico, DALENSINOBASICO.DB.Select(DALENSINOBASICO.Matricula.Columns.Fk_Aluno, DALENSINOBASICO.Matricula.Columns.Fk_Nivel, DALENSINOBASICO.Turma.Columns.Fk_Escola, DALENSINOBASICO.Matricula.Columns.EscalaoAbonoFamilia, DALENSINOBASICO.Matricula.Columns.EscalaoAse, DALENSINOBASICO.Matricula.Columns.TransitaExtenso, DALENSINOBASICO.AvaliacaoMatriculaTurma.Columns.Fk_AvaliacaoMatricula).From(DALENSINOBASICO.Matricula.Schema).InnerJoin(DALENSINOBASICO.Turma.Pk_TurmaColumn, DALENSINOBASICO.Matricula.Fk_TurmaColumn).BuildSqlStatement() &
                 "left join " & InovarDal.DALENSINOBASICO.Tables.AvaliacaoMatriculaTurma & " on " & DALENSINOBASICO.Turma.Columns.Pk_Turma & " = " & DALENSINOBASICO.AvaliacaoMatriculaTurma.Fk_TurmaColumn.QualifiedName & " and " & DALENSINOBASICO.AvaliacaoMatriculaTurma.Columns.Fk_Matricula & " = " & DALENSINOBASICO.Matricula.Columns.Pk_Matricula &
                " Where " & DALENSINOBASICO.Turma.Columns.AnoLectivo & " = " & SharedFunctions.GetAnoLetivoCentral().ToString & " And " & DALENSINOBASICO.Matricula.Columns.Fk_Aluno & " in (" & String.Join(", ", listaAlunosIds) & ") And " & DALENSINOBASICO.Matricula.Columns.Fk_SituacaoDaMatricula & " not in (2, 3)")
 
@@ -884,7 +884,7 @@ Public Class ImportadorXLSX
 
         ' Quotes are doubled so each number stays inside its string literal. The returned
         ' OutroDocIdent is cut to 8 characters.
-        Dim dt2 = SQL.Q(BdItem.Identificacao, DALIDENT.DB.Select(DALIDENT.IdentAluno.Columns.Pk_IdentAluno, DALIDENT.IdentAluno.Columns.NumeroProcesso, "LEFT(" & DALIDENT.IdentAluno.Columns.OutroDocIdent & ", 8) OutroDocIdent").From(DALIDENT.IdentAluno.Schema).BuildSqlStatement & " Where " & String.Join(" or ", listaBis8Digitos.Select(Function(x) DALIDENT.IdentAluno.Columns.OutroDocIdent & " like '" & x.Replace("'", "''") & "%'")))
+        Dim dt2 = SQL.Q(BdItem.Ident, DALIDENT.DB.Select(DALIDENT.IdentAluno.Columns.Pk_IdentAluno, DALIDENT.IdentAluno.Columns.NumeroProcesso, "LEFT(" & DALIDENT.IdentAluno.Columns.OutroDocIdent & ", 8) OutroDocIdent").From(DALIDENT.IdentAluno.Schema).BuildSqlStatement & " Where " & String.Join(" or ", listaBis8Digitos.Select(Function(x) DALIDENT.IdentAluno.Columns.OutroDocIdent & " like '" & x.Replace("'", "''") & "%'")))
 
         For Each row As DataRow In dt.Rows
             Dim InfoMatricula As New NIFeBi() With {.BI = row.Try(DALIDENT.IdentAluno.Columns.OutroDocIdent), .IdAluno = row.Try(DALIDENT.IdentAluno.Columns.Pk_IdentAluno, 0), .Processo = row.Try(DALIDENT.IdentAluno.Columns.NumeroProcesso, 0)}

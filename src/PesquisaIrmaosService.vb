@@ -35,12 +35,12 @@ Public Class PesquisaIrmaosService
 
     Public Shared Function SearchForStudent(anoLetivo As Integer, codEscola As Integer, apelido As List(Of String), apelidosEE As List(Of String)) As List(Of Irmao)
         Dim res As DataTable
-        Dim idEscola = SQL.Q(BdItem.Toshiba, $"select PK_EscolaAgrupamento from D_EscolasAgrupamento where CodigoEscolaMISI = {codEscola}").FirstCell(0)
+        Dim idEscola = SQL.Q(BdItem.Ident, $"select PK_EscolaAgrupamento from D_EscolasAgrupamento where CodigoEscolaMISI = {codEscola}").FirstCell(0)
 
         ' {{0}} survives interpolation as {0}, which FormatWith later fills with the name filter.
         ' Guardian data comes through a left join, so students without one are still returned with
         ' an empty NomeEE.
-        Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, FK_Ano, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Toshiba)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6) and M_Turma.FK_Escola = {idEscola} and ({{0}}) "
+        Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, FK_Ano, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6) and M_Turma.FK_Escola = {idEscola} and ({{0}}) "
         Dim likeApelidoAluno As String = ""
         Dim likeNomeEE As String = ""
 
@@ -83,13 +83,13 @@ Public Class PesquisaIrmaosService
 
         ' Each pass adds its rows to res. The same student can come back from several passes, and
         ' repeats are removed later by student id.
-        res = SQL.Q(BdItem.Alunos, query.FormatWith(likeApelidoAluno))
+        res = SQL.Q(BdItem.Basico, query.FormatWith(likeApelidoAluno))
         If Not String.IsNullOrEmpty(likeNomeEE) Then
-            Dim res2 = SQL.Q(BdItem.Alunos, query.FormatWith(likeNomeEE))
+            Dim res2 = SQL.Q(BdItem.Basico, query.FormatWith(likeNomeEE))
             res.Merge(res2)
         End If
         If Not String.IsNullOrEmpty(likeQuery) Then
-            Dim res2 = SQL.Q(BdItem.Alunos, query.FormatWith(likeQuery))
+            Dim res2 = SQL.Q(BdItem.Basico, query.FormatWith(likeQuery))
             res.Merge(res2)
         End If
 
@@ -98,7 +98,7 @@ Public Class PesquisaIrmaosService
             ' enrolment line. Here the columns are FK_SituacaoMatricula, FK_EscolaAgrupamento and
             ' EncarregadoEducacao, so this query cannot share the text of the regular one. It uses
             ' the same idEscola.
-            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, FK_Ano, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Toshiba)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula in (1, 8, 6) and M_Turma.FK_EscolaAgrupamento = {idEscola} and ({{0}}) "
+            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, FK_Ano, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula in (1, 8, 6) and M_Turma.FK_EscolaAgrupamento = {idEscola} and ({{0}}) "
 
             If apelido.Any() Then
                 Dim apelidosLike As New List(Of String)
@@ -169,19 +169,19 @@ Public Class PesquisaIrmaosService
         Dim res As DataTable
         ' A MISI code can map to several schools, so all the distinct ids are kept and used in an
         ' "in" list below.
-        Dim idEscola = SQL.Q(BdItem.Toshiba, $"select PK_EscolaAgrupamento from D_EscolasAgrupamento where CodigoEscolaMISI = {codEscola}").Distinct("PK_EscolaAgrupamento")
+        Dim idEscola = SQL.Q(BdItem.Ident, $"select PK_EscolaAgrupamento from D_EscolasAgrupamento where CodigoEscolaMISI = {codEscola}").Distinct("PK_EscolaAgrupamento")
 
         ' An unknown school code returns Nothing without running any enrolment query.
         If Not idEscola.Any Then
             Return Nothing
         End If
 
-        Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, FK_Ano, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Toshiba)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6) and M_Turma.FK_Escola in ({String.Join(", ", idEscola)})  and numeroprocesso = {processo}"
-        res = SQL.Q(BdItem.Alunos, query)
+        Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, FK_Ano, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6) and M_Turma.FK_Escola in ({String.Join(", ", idEscola)})  and numeroprocesso = {processo}"
+        res = SQL.Q(BdItem.Basico, query)
 
         If SubSistema.TemProfissional(False) Then
             ' Unlike the regular query, only enrolment situation 1 is accepted here.
-            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, FK_Ano, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Toshiba)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1 and M_Turma.FK_EscolaAgrupamento in ({String.Join(", ", idEscola)})  and numeroprocesso = {processo}"
+            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, FK_Ano, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1 and M_Turma.FK_EscolaAgrupamento in ({String.Join(", ", idEscola)})  and numeroprocesso = {processo}"
             res.Merge(SQL.Q(BdItem.Profissional, query))
         End If
         'Vamos agora validar quem existe naquela escola
@@ -216,11 +216,11 @@ Public Class PesquisaIrmaosService
     Public Shared Function GetStudentByFKAluno(fkAluno As Integer, anoLetivo As Integer) As Irmao
         Dim res As DataTable
 
-        Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Toshiba)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6)  and pk_identaluno = {fkAluno}"
-        res = SQL.Q(BdItem.Alunos, query)
+        Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6)  and pk_identaluno = {fkAluno}"
+        res = SQL.Q(BdItem.Basico, query)
 
         If SubSistema.TemProfissional(False) Then
-            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar   from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Toshiba)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Toshiba)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1  and pk_identaluno = {fkAluno}"
+            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar   from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1  and pk_identaluno = {fkAluno}"
             res.Merge(SQL.Q(BdItem.Profissional, query))
         End If
         'Vamos agora validar quem existe naquela escola

@@ -1469,6 +1469,7 @@ Public Module UiExtensions
         Return list
     End Function
 
+    <Extension()>
     Public Sub TrySetAutoDropDownWidth(ByVal cmb As ComboBox)
 
         Dim source = TryCast(cmb.DataSource, DataTable)
@@ -1581,6 +1582,7 @@ Public Module UiExtensions
         Return TryCast(subControl.Control, T)
     End Function
 
+    <Extension()>
     Public Function ReduzNomeEscolaMunicipio(nomeEscola As String, nomeMunicipio As String) As String
         ' Replace changes every occurrence, not just the leading one. Both capitalisations are
         ' handled.
@@ -1597,6 +1599,7 @@ Public Module UiExtensions
     End Function
 
 
+    <Extension()>
     Public Function ReduzNomeCursoMunicipio(nomeCurso As String) As String
 
         ' The longer "Ensino Secundário, " prefix is removed before the general "Ensino " one.
