@@ -4,7 +4,7 @@ set -euo pipefail
 cd "$(dirname "${BASH_SOURCE[0]}")/.."
 
 need=()
-for pkg in mono-complete xvfb xauth mariadb-server; do
+for pkg in mono-complete xvfb xauth mariadb-server curl; do
     dpkg -s "$pkg" >/dev/null 2>&1 || need+=("$pkg")
 done
 if [ ${#need[@]} -gt 0 ]; then
@@ -18,7 +18,16 @@ fi
 db_dir="$PWD/.mariadb"
 db_socket="$db_dir/mariadb.sock"
 db_pid_file="$db_dir/mariadbd.pid"
+central_dir="$PWD/.central"
+central_pid_file="$central_dir/central.pid"
+# The central's pid, if that process is still the central's stand-in.
+central_pid() {
+    [ -f "$central_pid_file" ] && grep -qa Central.exe "/proc/$(cat "$central_pid_file")/cmdline" 2>/dev/null &&
+        cat "$central_pid_file"
+}
 stop_services() {
+    pid="$(central_pid)" && kill "$pid" 2>/dev/null || true
+    rm -f "$central_pid_file"
     [ -f "$db_pid_file" ] && kill "$(cat "$db_pid_file")" 2>/dev/null || true
 }
 trap stop_services EXIT
@@ -44,3 +53,29 @@ if [ "$fresh_db" = 1 ] || ! mariadb --socket="$db_socket" -e 'use inovar' 2>/dev
 fi
 
 dotnet build CentralMatriculas.sln -c Release -nologo -v q
+
+# The municipal central's stand-in (stubs/Central) on 127.0.0.1:5080, its settings in
+# stubs/Central/central.json, its state in .central/ (emptied for the test command); the program's
+# settings (src/app.config: CentralUrl, CentralApiKey) point at it.
+mkdir -p "$central_dir"
+if pid="$(central_pid)"; then
+    kill "$pid" 2>/dev/null || true
+    sleep 0.5
+fi
+rm -f "$central_pid_file"
+[ "$fresh_db" = 1 ] && rm -f "$central_dir/central-data.json" "$central_dir/central-data.json.tmp"
+mono stubs/Central/bin/Release/net48/Central.exe stubs/Central/central.json "$central_dir" >"$central_dir/central.log" 2>&1 &
+echo $! >"$central_pid_file"
+central_up=0
+for _ in $(seq 30); do
+    if curl -sf -H 'apikey: chave-central-local' http://127.0.0.1:5080/api/configuracao >/dev/null 2>&1; then
+        central_up=1
+        break
+    fi
+    sleep 0.5
+done
+if [ "$central_up" != 1 ]; then
+    echo "The central's stand-in did not answer on 127.0.0.1:5080; see $central_dir/central.log" >&2
+    cat "$central_dir/central.log" >&2
+    exit 1
+fi

@@ -53,7 +53,7 @@ Public Class AlunosQueSaemController
 
         ' OutroDocIdent keeps only the first 8 characters and OutroDocIdentX keeps the full value.
         ' A null document becomes an empty string in both.
-        Dim infoAll As SqlQuery = DALIDENT.DB.Select(IdentAluno.Columns.Pk_IdentAluno, IdentAluno.Columns.Id_TipoDocIdent, "substring(isnull(" & IdentAluno.Columns.OutroDocIdent & ", ''), 1, 8) OutroDocIdent", "isnull(" & IdentAluno.Columns.OutroDocIdent & ", '') OutroDocIdentX", IdentAluno.Columns.NumeroProcesso, IdentAluno.Columns.Nome).From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).In(alunos)
+        Dim infoAll As SqlQuery = DALIDENT.DB.Select(IdentAluno.Columns.Pk_IdentAluno, IdentAluno.Columns.Id_TipoDocIdent, "substring(isnull(" & IdentAluno.Columns.OutroDocIdent & ", ''), 1, 8) OutroDocIdent", "isnull(" & IdentAluno.Columns.OutroDocIdent & ", '') OutroDocIdentX", IdentAluno.Columns.NumeroProcesso, IdentAluno.Columns.NFiscal, IdentAluno.Columns.Nome).From(IdentAluno.Schema).Where(IdentAluno.Columns.Pk_IdentAluno).In(alunos)
         Dim info As List(Of Identificacao) = infoAll.ExecuteTypedList(Of Identificacao)()
 
         Dim clientCh As New RestClient(GetUrlCentral())

@@ -9,7 +9,8 @@ Imports InovarDal.SubSonicHelper.ConnString
 Public Module BaseDeDados
 
     Private ReadOnly tabelas As String() = {"I_IdentAluno", "D_EscolasAgrupamento", "D_NomeAnoEscolar", "D_EncarregadoEducacao",
-        "M_Matricula", "M_Turma", "Escolas_MISI", "EscolasPrivado_MISI", "Agrupamentos_MISI", "Concelhos_MISI"}
+        "M_Matricula", "M_Turma", "M_AvaliacaoMatriculaTurma", "Escolas_MISI", "EscolasPrivado_MISI", "Agrupamentos_MISI",
+        "Concelhos_MISI", "CentralCursos"}
 
     ''' <summary>Registers the connection strings and empties the tables the tests fill.</summary>
     Public Sub Prepara()

@@ -85,6 +85,10 @@ Namespace InovarDal.DALMISI
         Protected Overrides ReadOnly Property PrimaryKey As String = "Pk_AgrupamentoMISI"
     End Class
 
+    Public Class Agrupamentos_MisiCollection
+        Inherits RecordList(Of Agrupamentos_Misi, Agrupamentos_MisiCollection)
+    End Class
+
     Public Class Concelhos_Misi
         Inherits RecordBase(Of Concelhos_Misi)
         Public Shared ReadOnly Schema As New TableSchema.Table("Concelhos_MISI", BdItem.Misi)

@@ -72,6 +72,8 @@ Namespace InovarSisoDal.CentralCandidaturas
     ''' criteria the central ranks it by.
     ''' </summary>
     Public Class CandidaturaLinha
+        ' Assigned by the central, unique among all lines (MarcaColucacaoNaLinha names a line by it).
+        Public Property Id As Integer
         Public Property NumeroDeIdentificacao As String
         Public Property AnoLetivo As Integer
         Public Property OrdemPreferencia As Integer
@@ -107,6 +109,7 @@ Namespace InovarSisoDal.CentralCandidaturas
         Public Property ColocadaPorForcaMaior As Boolean
         Public Property InvalidadaPorForcaMaior As Boolean
         Public Property JustificacaoForcaMaior As String
+        Public Property Colocada As Boolean
 
         ''' <summary>
         ''' The wanted subjects as one text, joined with ", " (empty when there are none).
@@ -168,10 +171,17 @@ Namespace InovarSisoDal.CentralCandidaturas
     End Class
 
     ''' <summary>
-    ''' An offer (school and course) of the group, as the central's comparator lists it. The program
-    ''' only passes these objects on; it reads none of their members.
+    ''' An offer (school and course) of the group, as the central's comparator lists it, with the
+    ''' number of applications made to it.
     ''' </summary>
     Public Class OfertasCentral
+        Public Property CodigoEscola As Integer
+        Public Property NomeEscola As String
+        Public Property CodigoCurso As Integer
+        Public Property NomeCurso As String
+        Public Property AnoCurricular As Integer
+        Public Property Vagas As Integer
+        Public Property NumeroCandidaturas As Integer
     End Class
 
 End Namespace
