@@ -26,7 +26,7 @@ Public Class CandidaturasMudancaCursoController
 
         Dim ra As New InovarDal.DALIDENT.IdentAluno(InovarDal.DALIDENT.IdentAluno.Columns.NumeroProcesso, processo)
 
-        If ra Is Nothing Then Return New ResultadoOperacao(False, "Número de processo inválido")
+        If ra.IsNew Then Return New ResultadoOperacao(False, "Número de processo inválido")
 
         ' Enrolment and guardian extras are read for the session's school year, not for the
         ' _anoLetivo argument.

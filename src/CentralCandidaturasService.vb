@@ -81,7 +81,6 @@ Public Class CentralCandidaturasService
         Dim respostas As New Dictionary(Of String, String)
         pbar?.SetMinMaxProgressBar(0, candidaturas.Count)
         For Each candidatura In candidaturas
-            candidatura.AnoLetivo = anoLetivo
             respostas(candidatura.NumeroDeIdentificacao & " " & candidatura.NomeAluno) =
                 EnviaCandidaturas(codigoMunicipio, anoLetivo, codigoAgrupamento, candidatura, "api/candidaturas/RecebeCandidatura", utilizador).Conteudo
             pbar?.ReportProgress(respostas.Count, "", "A enviar candidaturas à central...")

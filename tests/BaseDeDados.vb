@@ -10,7 +10,7 @@ Public Module BaseDeDados
 
     Private ReadOnly tabelas As String() = {"I_IdentAluno", "D_EscolasAgrupamento", "D_NomeAnoEscolar", "D_EncarregadoEducacao",
         "M_Matricula", "M_Turma", "M_AvaliacaoMatriculaTurma", "Escolas_MISI", "EscolasPrivado_MISI", "Agrupamentos_MISI",
-        "Concelhos_MISI", "CentralCursos"}
+        "Concelhos_MISI", "CentralCursos", "M_Curso", "T_Codigos_Postais", "Q_MatriculaDadosExtraEE"}
 
     ''' <summary>Registers the connection strings and empties the tables the tests fill.</summary>
     Public Sub Prepara()
