@@ -58,6 +58,11 @@ Public Class CentralCandidaturasService
         Return New RestClient(SharedFunctions.GetUrlCentral()).Execute(request)
     End Function
 
+    ''' <summary>The central's answer read as T; Nothing when the request failed or the answer is not a T.</summary>
+    Private Shared Function Le(Of T As New)(request As RestRequest) As T
+        Return New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of T)(request).Data
+    End Function
+
     ''' <summary>The text of a JSON string answer, without its quotes.</summary>
     Private Shared Function Texto(response As IRestResponse) As String
         If response.ResponseStatus <> ResponseStatus.Completed Then Return response.ErrorMessage
@@ -108,7 +113,7 @@ Public Class CentralCandidaturasService
     ''' <summary>The hashes the central keeps of the applications imported with these portal process numbers.</summary>
     Public Shared Function GetHashes(idsMatricula As List(Of String)) As List(Of HashCandidatura)
         Dim request = Pedido("api/candidaturas/GetHashes", Method.POST, SharedFunctions.GetCodMunicipio(), SharedFunctions.GetCodAgrupamento(), idsMatricula)
-        Return If(New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of List(Of HashCandidatura))(request).Data, New List(Of HashCandidatura))
+        Return If(Le(Of List(Of HashCandidatura))(request), New List(Of HashCandidatura))
     End Function
 
     Public Shared Sub DeleteByIdPortal(idMatricula As String)
@@ -120,7 +125,7 @@ Public Class CentralCandidaturasService
         Dim candidaturas As New List(Of CandidaturaCab)
         For Each ano In anos
             Dim request = Pedido($"api/candidaturas/GetForAnoLetivo/{codigoAgrupamento}/{anoLetivo}/{ano}", Method.GET, codigoMunicipio, codigoAgrupamento)
-            Dim recebidas = New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of List(Of CandidaturaCab))(request).Data
+            Dim recebidas = Le(Of List(Of CandidaturaCab))(request)
             If recebidas IsNot Nothing Then candidaturas.AddRange(recebidas.Where(Function(c) Not c.ImportadaDoPortal))
         Next
         Return candidaturas
@@ -157,7 +162,7 @@ Public Class CentralCandidaturasService
     ''' <summary>The file at the central's path, as (name, contents); Nothing when there is none.</summary>
     Public Shared Function GetFile(caminho As String) As Tuple(Of String, Byte())
         Dim request = Pedido(caminho, Method.GET, SharedFunctions.GetCodMunicipio(), SharedFunctions.GetCodAgrupamento())
-        Dim anexo = New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of Anexo)(request).Data
+        Dim anexo = Le(Of Anexo)(request)
         If anexo Is Nothing OrElse anexo.Conteudo Is Nothing Then Return Nothing
         Return Tuple.Create(anexo.Nome, Convert.FromBase64String(anexo.Conteudo))
     End Function
