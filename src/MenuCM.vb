@@ -127,7 +127,7 @@ Public Class MenuCM
         listaOfertas.ForEach(Sub(x) listaDeOfertasParaCombo.Rows.Add(x.Escola & " - " & x.Curso, _
                                                 ReduzNomeEscolaMunicipio(x.Escola, NegocioEstatico.GetNomeMunicipio) & " - " & ReduzNomeCursoMunicipio(x.Curso)))
 
-        cmbOfertas.setDataSourceV1(listaDeOfertasParaCombo)
+        cmbOfertas.SetDataSource(listaDeOfertasParaCombo)
         cmbOfertas.SelectedIndex = 0
         AddHandler cmbOfertas.SelectedValueChanged, AddressOf cmbOfertas_SelectedValueChanged
 
@@ -220,7 +220,7 @@ Public Class MenuCM
 
     Private Sub CallFiltragem()
         Dim toSearch As String = StripAccents(txtFiltro.Text)
-        If toSearch = marcaAguaPesquisa Then toSearch = ""
+        If txtFiltro.Text = marcaAguaPesquisa Then toSearch = ""
         If ctrlCandidatos IsNot Nothing Then ctrlCandidatos.btnFiltro_Click(toSearch)
 
         If ctrlQueSaem IsNot Nothing Then ctrlQueSaem.btnFiltro_Click(toSearch)

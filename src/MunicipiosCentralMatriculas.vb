@@ -106,7 +106,7 @@ Public Class MunicipiosCentralMatriculas
         If Not lCandidaturas.Any() Then Return
         Dim listaOfertas As List(Of Municipio.EscolaECursoParaCombo) = New List(Of Municipio.EscolaECursoParaCombo)
         Dim ofertas = lCandidaturas.Select(Function(l) New _
-                                                      With {.NomeEscola = l.NomeEscola, .NomeCurso = l.NomeCurso}).Distinct()
+                                                      With {Key .NomeEscola = EscolaDaOferta(l), Key .NomeCurso = l.NomeCurso}).Distinct()
         ofertas.ForEach(Sub(x)
                             listaOfertas.Add(New Municipio.EscolaECursoParaCombo _
                                              With {
@@ -118,6 +118,11 @@ Public Class MunicipiosCentralMatriculas
         actionOfertas(listaOfertas)
     End Sub
 
+    ''' <summary>The full name of the school of the row's offer: its first line in this group.</summary>
+    Private Function EscolaDaOferta(o As DGRowObject) As String
+        Return o.OriginalObject.LinhasCandidatura.First(Function(l) l.CodigoAgrupamento = GetCodAgrupamento()).NomeEscola
+    End Function
+
     Private Sub dgMatriculas_CellClick(sender As Object, e As Gizmox.WebGUI.Forms.DataGridViewCellEventArgs) _
         Handles dgMatriCulas.CellClick
         If e.ColumnIndex = dgtEditar.Index Then
@@ -125,7 +130,7 @@ Public Class MunicipiosCentralMatriculas
             ' Narrows every loaded application to its lines in this cluster that flag siblings,
             ' then drops applications left with none; this list is only used by the siblings form.
             Dim todasCandidaturas As List(Of CandidaturaCab) =
-                    lCandidaturas.Select(Function(x) x.OriginalObject).ToList()
+                    lCandidaturas.Select(Function(x) x.OriginalObject).ToList().DeepClone()
             todasCandidaturas.ForEach(
                 Sub(x)
                     x.LinhasCandidatura.RemoveAll(
@@ -329,7 +334,7 @@ Public Class MunicipiosCentralMatriculas
         ' When either value is set, both school and course must equal the filter values, so
         ' callers pass the pair from one offer.
         If Not String.IsNullOrEmpty(filtroEscola) OrElse Not String.IsNullOrEmpty(filtroCurso) Then _
-            dgrTemp.RemoveAll(Function(x) Not x.NomeEscola = filtroEscola OrElse Not x.NomeCurso = filtroCurso)
+            dgrTemp.RemoveAll(Function(x) Not EscolaDaOferta(x) = filtroEscola OrElse Not x.NomeCurso = filtroCurso)
         ' Rows are added in order of student name; filter values 1 to 4 come from PreencheFiltros.
         For Each o In dgrTemp.OrderBy(Function(x) x.NomeAluno)
             Select Case CInt(cmbFiltros.SelectedValue)
