@@ -313,8 +313,8 @@ Public Class MenuCM
 
     Private Sub AbreRepetentes()
         Using form As New JGerarCandidaturasRepetentes()
-            form.ShowDialog()
             form.Populate(cmbAno.SelectedValue)
+            form.ShowDialog()
         End Using
     End Sub
     Private Sub NovaCandidatura()
