@@ -1,0 +1,33 @@
+Imports CentralMatriculas
+
+' Job 22: the placement lists the central published, listed and downloaded.
+Public Class JDocumentosTests
+
+    Private Const Agrupamento As Integer = 172315
+
+    <Fact>
+    Public Sub DescarregaAListaEscolhida()
+        Sessao(Agrupamento)
+        CentralCandidaturasService.EnviaCandidaturas(Municipio, AnoLetivoCentral, Agrupamento,
+            New With {.Nome = "Colocados-315.pdf", .AnoLetivo = AnoLetivoCentral, .Conteudo = Convert.ToBase64String({3, 1, 5})}, "api/ficheiros/Publica", "teste")
+
+        ' As MenuCM.PopulateForm and lblDocs_LinkClicked use it.
+        Dim controller As New FicheirosCandidaturaController()
+        Assert.True(controller.TemDocumentosDisponiveis)
+        NoDialogo(Of JDocumentos)(Sub()
+                                      Dim d As New JDocumentos()
+                                      d.Populate(controller)
+                                      d.ShowDialog()
+                                  End Sub,
+            Sub(d)
+                Assert.Equal("Colocados-315.pdf", d.dgDocumentos.Rows(0).Cells(0).Value)
+                d.dgDocumentos.CurrentCell = d.dgDocumentos.Rows(0).Cells(0)
+                d.btnDescarregar.PerformClick()
+            End Sub)
+
+        Dim descarregado = IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("DownloadsFolder"), "Colocados-315.pdf")
+        Assert.Equal(New Byte() {3, 1, 5}, IO.File.ReadAllBytes(descarregado))
+        IO.File.Delete(descarregado)
+    End Sub
+
+End Class

@@ -1,0 +1,59 @@
+Imports CentralMatriculas
+Imports ClosedXML.Excel
+Imports InovarSisoDal.CentralCandidaturas
+
+' Job 13 through its form: the user picks the portal's spreadsheet and the applications go to the central.
+Public Class frmImportarCandidaturasPortalEscolasTests
+
+    Private Const Agrupamento As Integer = 172311
+
+    Private Shared Function Folha() As String
+        Dim caminho = IO.Path.Combine(IO.Path.GetTempPath(), "portal-" & Guid.NewGuid().ToString() & ".xlsx")
+        Using livro As New XLWorkbook()
+            Dim registos As String()() = {
+                New String() {"N Processo", "Estado Atual da Matricula", "Nome Completo Aluno", "Tipo Documento", "Nr de Documento", "Nascimento Aluno",
+                              "Codigo Escola DGRHE 1", "Nome Escola 1", "Nivel Ensino 1", "Ano Tipo Grau 1"},
+                New String() {"P-31", "Ativa", "Lia Mar", "Cartão de Cidadão", "31313131", "2015-03-02", "5311", "Escola Básica do Mar", "Básico", "5"}}
+            Dim planilha = livro.Worksheets.Add("Candidaturas")
+            For r = 0 To registos.Length - 1
+                For c = 0 To registos(r).Length - 1
+                    planilha.Cell(r + 1, c + 1).SetValue(registos(r)(c))
+                Next
+            Next
+            livro.SaveAs(caminho)
+        End Using
+        Return caminho
+    End Function
+
+    ''' <summary>Types the path into the file dialog (Mono's own form) and opens it.</summary>
+    Private Shared Sub EscolheFicheiro(dialogo As Form, caminho As String)
+        Todos(Of ComboBox)(dialogo).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = caminho
+        Todos(Of Button)(dialogo).First(Function(b) b.Text.Contains("Open")).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ImportaAFolhaEscolhidaEAvisaOMenu()
+        Sessao(Agrupamento)
+        Insere("Escolas_MISI", "Cod_Escola", 5311, "Nome", "Escola Básica do Mar", "Agrup_Id", Agrupamento)
+        Insere("CentralCursos", "Codigo", 3, "Nome", "Ensino Básico", "AnoCurricularInicial", 5, "AnoCurricularFinal", 13)
+        Dim caminho = Folha()
+        Dim importadas = 0
+
+        ' As MenuCM.ImportarCandidaturas opens it.
+        Dim fr As New frmImportarCandidaturasPortalEscolas()
+        AddHandler fr.CandidaturasImportadas, Sub() importadas += 1
+        fr.AnoCurricular = 9
+        fr.AnoCurricularDescricao = "5.º Ano"
+        fr.candidaturasNoSistema = New List(Of CandidaturaCab)
+        NoDialogo(Of frmImportarCandidaturasPortalEscolas)(Sub() fr.ShowDialog(),
+            Sub(f)
+                Assert.Equal("Ano curricular: 5.º Ano", f.lblAnoCurricular.Text)
+                NoDialogo(Of Form)(Sub() f.btnEscolherFicheiro.PerformClick(), Sub(d) EscolheFicheiro(d, caminho))
+                Assert.Equal("Candidaturas enviadas com sucesso : 1", f.txtResultado.Text)
+            End Sub)
+
+        Assert.Equal(1, importadas)
+        Assert.Contains(New CandidaturasController().getCandidaturas(9), Function(c) c.NomeAluno = "Lia Mar" AndAlso c.ImportadaDoPortal)
+    End Sub
+
+End Class
