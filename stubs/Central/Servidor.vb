@@ -177,12 +177,9 @@ Public Class Servidor
                 End Select
             Case "reclamacao"
                 Select Case acao
-                    ' The names the program calls, and the ones the brief of this stand-in gives.
                     Case "removeareainfluenciaereclamacaoresidenciaee" : Return MarcaSituacao(pedido, AddressOf ResidenciaEE, SITUACAOINFLUENCIA.NAO)
-                    Case "removeareainfluenciaereclamacaotrabalhoee", "removeareainfluenciaresidenciaereclamacaotrabalhoee"
-                        Return MarcaSituacao(pedido, AddressOf TrabalhoEE, SITUACAOINFLUENCIA.NAO)
-                    Case "removeareainfluenciaereclamacaoresidenciaaluno", "removeareainfluenciaresidenciaereclamacaoaluno"
-                        Return MarcaSituacao(pedido, AddressOf ResidenciaAluno, SITUACAOINFLUENCIA.NAO)
+                    Case "removeareainfluenciaereclamacaotrabalhoee" : Return MarcaSituacao(pedido, AddressOf TrabalhoEE, SITUACAOINFLUENCIA.NAO)
+                    Case "removeareainfluenciaereclamacaoresidenciaaluno" : Return MarcaSituacao(pedido, AddressOf ResidenciaAluno, SITUACAOINFLUENCIA.NAO)
                     Case "getreclamacoes" : Return GetReclamacoes(pedido)
                 End Select
             Case "comparador"
@@ -582,9 +579,7 @@ Public Class Servidor
                 .NomeEscola = NomeDaEscola(g.Key.Item1, g.Select(Function(t) t.Item2.NomeEscola)),
                 .CodigoCurso = g.Key.Item2,
                 .NomeCurso = If(g.Select(Function(t) t.Item2.NomeCurso).FirstOrDefault(Function(n) Not String.IsNullOrEmpty(n)), ""),
-                .AnoCurricular = anoCurricular,
-                .Vagas = 0,
-                .NumeroCandidaturas = g.Select(Function(t) t.Item1.Id).Distinct().Count()}).
+                .AnoCurricular = anoCurricular}).
             OrderBy(Function(o) o.CodigoEscola).ThenBy(Function(o) o.CodigoCurso).ToList()
         Return Ok(ofertas)
     End Function

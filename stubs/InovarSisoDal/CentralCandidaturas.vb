@@ -171,8 +171,7 @@ Namespace InovarSisoDal.CentralCandidaturas
     End Class
 
     ''' <summary>
-    ''' An offer (school and course) of the group, as the central's comparator lists it, with the
-    ''' number of applications made to it.
+    ''' An offer (school and course) of the group, as the central's comparator lists it.
     ''' </summary>
     Public Class OfertasCentral
         Public Property CodigoEscola As Integer
@@ -180,8 +179,6 @@ Namespace InovarSisoDal.CentralCandidaturas
         Public Property CodigoCurso As Integer
         Public Property NomeCurso As String
         Public Property AnoCurricular As Integer
-        Public Property Vagas As Integer
-        Public Property NumeroCandidaturas As Integer
     End Class
 
 End Namespace
