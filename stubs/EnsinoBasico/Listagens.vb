@@ -142,7 +142,7 @@ Namespace EnsinoBasico
         Public Sub New(candidaturas As List(Of CandidaturaCab), codAgrupamento As Integer, anoDescricao As String)
             MyBase.New("Lista de candidatos redutores de turma", codAgrupamento, anoDescricao,
                        {"Nome do aluno", "N.º de identificação", "Processo", "Data de nascimento", "CEI", "Opções no agrupamento"},
-                       {220, 100, 60, 80, 40, 270})
+                       {220, 100, 60, 100, 40, 250})
             AddSeccao("", candidaturas.OrderBy(Function(c) c.NomeAluno).Select(Function(c) New String() {
                 c.NomeAluno, c.NumeroDeIdentificacao, If(c.Processo = 0, "", c.Processo.ToString()), c.DataNascimento.ToString("dd-MM-yyyy"),
                 If(c.NeeCei, "Sim", "Não"),
@@ -157,7 +157,7 @@ Namespace EnsinoBasico
         Public Sub New(candidaturas As List(Of CandidaturaCab), codAgrupamento As Integer, anoDescricao As String, incluirColunaTardia As Boolean)
             MyBase.New("Lista de candidatos por oferta", codAgrupamento, anoDescricao,
                        {"Nome do aluno", "N.º de identificação", "Preferência", "Origem", "Data de nascimento", "Tardia"}.Take(If(incluirColunaTardia, 6, 5)).ToArray(),
-                       {260, 110, 70, 90, 90, 60})
+                       {250, 110, 70, 90, 100, 60})
             Dim linhas = From c In candidaturas From l In c.LinhasCandidatura Where l.CodigoAgrupamento = codAgrupamento Select c, l
             For Each oferta In linhas.GroupBy(Function(t) t.l.NomeEscola & " - " & t.l.NomeCurso).OrderBy(Function(g) g.Key)
                 AddSeccao(oferta.Key, oferta.OrderBy(Function(t) t.l.OrdemPreferencia).ThenBy(Function(t) t.c.NomeAluno).Select(Function(t) New String() {
