@@ -204,9 +204,19 @@ Public Class CentralCandidaturasService
         Return agrupamentos
     End Function
 
-    ''' <summary>The public schools of this group.</summary>
+    ''' <summary>
+    ''' The schools of this group after an entry for none (code 0); for the private schools and IPSS
+    ''' (group 999999), the private schools.
+    ''' </summary>
     Public Shared Function DaEscolaAgrupamento(codigoAgrupamento As Integer) As List(Of Escolas_Misi)
-        Return DALMISI.DB.Select().From(Escolas_Misi.Schema).Where(Escolas_Misi.Columns.Agrup_Id).IsEqualTo(codigoAgrupamento).ExecuteAsCollection(Of Escolas_MisiCollection)().ToList()
+        Dim escolas As New List(Of Escolas_Misi) From {New Escolas_Misi With {.Nome = "<Escola>"}}
+        If codigoAgrupamento = 999999 Then
+            escolas.AddRange(DALMISI.DB.Select().From(EscolasPrivado_Misi.Schema).ExecuteAsCollection(Of EscolasPrivado_MisiCollection)().
+                             Select(Function(p) New Escolas_Misi With {.Cod_Escola = CInt(p.Codigo), .Nome = p.Designacao}))
+        Else
+            escolas.AddRange(DALMISI.DB.Select().From(Escolas_Misi.Schema).Where(Escolas_Misi.Columns.Agrup_Id).IsEqualTo(codigoAgrupamento).ExecuteAsCollection(Of Escolas_MisiCollection)())
+        End If
+        Return escolas
     End Function
 
 End Class

@@ -62,13 +62,13 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 			txtCodPostalAluno.Enabled = False
 		Else
 
-			For Each ctrl As Control In GroupBox1.Controls
+			For Each ctrl As System.Windows.Forms.Control In GroupBox1.Controls
 				ctrl.Enabled = False
 			Next
-			For Each ctrl As Control In GroupBox2.Controls
+			For Each ctrl As System.Windows.Forms.Control In GroupBox2.Controls
 				ctrl.Enabled = False
 			Next
-			For Each ctrl As Control In GroupBox3.Controls
+			For Each ctrl As System.Windows.Forms.Control In GroupBox3.Controls
 				ctrl.Enabled = False
 			Next
 
@@ -390,7 +390,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 		' Motives load once. Afterwards the existing items are reused.
 		If cmbMotivoDaExclusao.Items.Any() Then Return
 
-		Dim motivos As List(Of String) = CandidaturasController.GetListaDeJustificacoesExclusao()
+		Dim motivos As List(Of String) = CandidaturasController.GetListaDeJustificacoesExclusao(False)
 		Dim table As New DataTable
 		table.SetStructure(Of String, String)()
 

@@ -152,6 +152,7 @@ Public Class Servidor
                     Case "getbyid" : Return GetByID(pedido)
                     Case "validacandidatura" : Return ValidaCandidatura(pedido)
                     Case "marcacolucacaonalinha" : Return MarcaColocacaoNaLinha(pedido)
+                    Case "atualizalinhacandidatura" : Return AtualizaLinhaCandidatura(pedido)
                     Case "getalunosparafora" : Return GetAlunosParaFora(pedido)
                     Case "atualizadadoscandidatura" : Return AtualizaDadosCandidatura(pedido, False)
                     Case "corrigedadoscandidaturainovaralunos" : Return AtualizaDadosCandidatura(pedido, True)
@@ -317,6 +318,18 @@ Public Class Servidor
         linha.Colocada = Verdadeiro(pedido.Cabecalho("colocado"))
         Grava()
         Return Ok(True)
+    End Function
+
+    ''' <summary>Puts the line sent (JSON) in the place of the line of the same id.</summary>
+    Private Function AtualizaLinhaCandidatura(pedido As Pedido) As Resposta
+        Dim nova = Corpo(Of CandidaturaLinha)(pedido)
+        If nova Is Nothing Then Return Invalido("Linha ilegível.")
+        Dim c = estado.Candidaturas.FirstOrDefault(Function(x) TemLinha(x, Function(l) l.Id = nova.Id))
+        If c Is Nothing Then Return NaoEncontrado("Linha de candidatura inexistente.")
+        If nova.DisciplinasDesejadas Is Nothing Then nova.DisciplinasDesejadas = New List(Of String)
+        c.LinhasCandidatura(c.LinhasCandidatura.FindIndex(Function(l) l.Id = nova.Id)) = nova
+        Grava()
+        Return Ok("Linha atualizada com sucesso")
     End Function
 
     ''' <summary>The identification number without its 3-character type prefix ("CC ", "BI ", "PA ", "AR "), if it has one.</summary>
