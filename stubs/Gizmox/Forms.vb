@@ -90,6 +90,16 @@ Namespace Gizmox.WebGUI.Forms
         Public Property CustomTemplate As String = ""
         Public Property CustomStyle As String = ""
         Public Property AllowDrag As Boolean
+
+        ''' <summary>Nothing is an empty text, as in Windows Forms (Mono's masked box throws on it).</summary>
+        Public Overrides Property Text As String
+            Get
+                Return MyBase.Text
+            End Get
+            Set(value As String)
+                MyBase.Text = If(value, "")
+            End Set
+        End Property
     End Class
 
     Public Class ComboBox
