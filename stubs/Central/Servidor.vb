@@ -165,6 +165,8 @@ Public Class Servidor
                     Case "savertp" : Return SaveRTP(pedido)
                     Case "deletertp" : Return DeleteRTP(pedido)
                     Case "getrtp" : Return GetRTP(pedido)
+                    Case "fundecomcandidaturadoportal" : Return FundeComCandidaturaDoPortal(pedido)
+                    Case "mudaescoladaslinhas" : Return MudaEscolaDasLinhas(pedido)
                 End Select
             Case "areasinfluencia"
                 Select Case acao
@@ -481,6 +483,47 @@ Public Class Servidor
                                           Select(Function(c) c.Id).ToList()
         estado.Candidaturas.RemoveAll(Function(c) apagadas.Contains(c.Id))
         estado.Anexos.RemoveAll(Function(a) apagadas.Contains(a.Id))
+        Grava()
+        Return Ok(True)
+    End Function
+
+    ''' <summary>
+    ''' Merges a continuation application (header id) into a portal application (header idPortal):
+    ''' the portal one takes what the group knows of the pupil (process, previous year's group and
+    ''' school, repetition, CEI, class reduction, allowance band, exclusion) and the continuation
+    ''' one is removed.
+    ''' </summary>
+    Private Function FundeComCandidaturaDoPortal(pedido As Pedido) As Resposta
+        Dim continuacao = Candidatura(pedido.CabecalhoInteiro("id"))
+        Dim portal = Candidatura(pedido.CabecalhoInteiro("idPortal"))
+        If continuacao Is Nothing OrElse portal Is Nothing Then Return NaoEncontrado("Candidatura inexistente.")
+        If Not portal.ImportadaDoPortal OrElse continuacao.Id = portal.Id Then Return Invalido("A candidatura escolhida não é do portal.")
+        portal.Processo = continuacao.Processo
+        portal.PkAluno = continuacao.PkAluno
+        portal.CodigoAgrupamentoAnoAnterior = continuacao.CodigoAgrupamentoAnoAnterior
+        portal.CodigoEscolaAnoAnterior = continuacao.CodigoEscolaAnoAnterior
+        portal.Repetente = continuacao.Repetente
+        portal.NeeCei = continuacao.NeeCei
+        portal.NeeReduzTurma = continuacao.NeeReduzTurma
+        portal.EscalaoAbonoFamilia = continuacao.EscalaoAbonoFamilia
+        portal.ExcluidaDaSeriacao = continuacao.ExcluidaDaSeriacao
+        portal.JustificacaoDaExclusao = continuacao.JustificacaoDaExclusao
+        estado.Candidaturas.Remove(continuacao)
+        estado.Anexos.RemoveAll(Function(a) a.Id = continuacao.Id)
+        Grava()
+        Return Ok(True)
+    End Function
+
+    ''' <summary>The lines of the sending group in these applications (body: their ids) move to the school of the path.</summary>
+    Private Function MudaEscolaDasLinhas(pedido As Pedido) As Resposta
+        Dim codigoEscola = pedido.ParametroInteiro(0)
+        Dim ids = Corpo(Of List(Of Integer))(pedido)
+        If codigoEscola = 0 OrElse ids Is Nothing Then Return Invalido("Falta a escola ou a lista de candidaturas.")
+        Dim agrupamento = pedido.CabecalhoInteiro("codigoagrupamento")
+        For Each linha In estado.Candidaturas.Where(Function(c) ids.Contains(c.Id)).SelectMany(Function(c) c.LinhasCandidatura).Where(Function(l) l.CodigoAgrupamento = agrupamento)
+            linha.CodigoEscola = codigoEscola
+            linha.NomeEscola = NomeDaEscola(codigoEscola, {})
+        Next
         Grava()
         Return Ok(True)
     End Function
