@@ -78,7 +78,7 @@ Public Class JExclusaoDaSeriacao
         If cmbMotivoDaExclusao.Items.Any Then Exit Sub
         Dim motivos As List(Of String) = CandidaturasController.GetListaDeJustificacoesExclusao(True)
         Dim dt As New DataTable
-        dt.SetStructure()
+        dt.SetStructure(Of String, String)()
         motivos.ForEach(Sub(x) dt.Rows.Add(x, x))
         cmbMotivoDaExclusao.SetDataSource(dt)
         cmbMotivoDaExclusao.TrySetAutoDropDownWidth()

@@ -50,6 +50,13 @@ Namespace Gizmox.WebGUI.Forms
 
     Public Class DataGridViewRow
         Inherits System.Windows.Forms.DataGridViewRow
+
+        ''' <summary>Each row made from the template has a style of its own (Mono's copy would share the template's).</summary>
+        Public Overrides Function Clone() As Object
+            Dim row = CType(MyBase.Clone(), DataGridViewRow)
+            row.DefaultCellStyle = New System.Windows.Forms.DataGridViewCellStyle(DefaultCellStyle)
+            Return row
+        End Function
     End Class
 
     Public Class DataGridViewColumn
@@ -73,8 +80,18 @@ Namespace Gizmox.WebGUI.Forms
     Public Class DataGridViewImageColumn
         Inherits DataGridViewColumn
         Public Sub New()
-            MyBase.New(New System.Windows.Forms.DataGridViewImageCell())
+            MyBase.New(New CelulaDeImagem())
         End Sub
+    End Class
+
+    ''' <summary>An image cell that holds no value shows the image the column's style gives for none, as Windows Forms does (Mono's shows nothing).</summary>
+    Friend Class CelulaDeImagem
+        Inherits System.Windows.Forms.DataGridViewImageCell
+
+        Protected Overrides Function GetFormattedValue(value As Object, rowIndex As Integer, ByRef cellStyle As System.Windows.Forms.DataGridViewCellStyle, valueTypeConverter As System.ComponentModel.TypeConverter, formattedValueTypeConverter As System.ComponentModel.TypeConverter, context As System.Windows.Forms.DataGridViewDataErrorContexts) As Object
+            If value Is Nothing AndAlso OwningColumn IsNot Nothing AndAlso TypeOf OwningColumn.DefaultCellStyle.NullValue Is Image Then Return OwningColumn.DefaultCellStyle.NullValue
+            Return MyBase.GetFormattedValue(value, rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+        End Function
     End Class
 
     Public Class DataGridViewCheckBoxColumn
