@@ -353,7 +353,7 @@ Public Class MunicipiosCentralMatriculas
                                                                   End Function) Then _
                         Continue For
                 Case 4
-                    If o.OriginalObject.LinhasCandidatura.Count > 1 OrElse o.OriginalObject.LinhasCandidatura.First.CodigoAgrupamento = GetCodAgrupamento Then
+                    If o.OriginalObject.LinhasCandidatura.Count > 1 OrElse o.OriginalObject.LinhasCandidatura.First.CodigoAgrupamento <> GetCodAgrupamento Then
                         Continue For
                     End If
             End Select

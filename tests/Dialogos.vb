@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Runtime.ExceptionServices
 Imports System.Windows.Forms
 
@@ -38,6 +39,11 @@ Public Module Dialogos
         End Try
         If erro IsNot Nothing Then ExceptionDispatchInfo.Capture(erro).Throw()
         Assert.True(aberto, "The dialog " & GetType(T).Name & " did not open.")
+    End Sub
+
+    ''' <summary>A click on a cell of the grid, as the grid raises it.</summary>
+    Public Sub Clica(grid As DataGridView, coluna As Integer, linha As Integer)
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(coluna, linha)})
     End Sub
 
     ''' <summary>The texts of the message windows open now.</summary>

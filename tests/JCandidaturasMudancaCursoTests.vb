@@ -18,13 +18,8 @@ Public Class JCandidaturasMudancaCursoTests
         Insere("M_Matricula", "PK_Matricula", 1300, "FK_Aluno", 13, "FK_Turma", 120, "FK_SituacaoDaMatricula", 1)
     End Sub
 
-    Private Sub NoFormulario(lista As List(Of String), acao As Action(Of JCandidaturasMudancaCurso))
-        NoDialogo(Of JCandidaturasMudancaCurso)(
-            Sub()
-                Dim frm As New JCandidaturasMudancaCurso
-                frm.PopulateForm(lista)
-                frm.ShowDialog()
-            End Sub,
+    Private Sub NoFormulario(abre As Action, acao As Action(Of JCandidaturasMudancaCurso))
+        NoDialogo(Of JCandidaturasMudancaCurso)(abre,
             Sub(frm)
                 Try
                     frm.txtProcesso.Text = "1300"
@@ -38,7 +33,17 @@ Public Class JCandidaturasMudancaCursoTests
 
     <Fact>
     Public Sub ACandidaturaChegaACentral()
-        NoFormulario(New List(Of String),
+        ' The candidates tab of the 10th year, as MenuCM shows it for Inovar's users.
+        CentralCandidaturasService.EnviaCandidaturas(Municipio, AnoLetivoCentral, Agrupamento, New InovarSisoDal.CentralCandidaturas.LogCandidaturas With {.CodAnoCurricular = 14, .AnoLetivo = AnoLetivoCentral.ToString()}, "api/candidaturas/RecebeLog", "teste")
+        SessionHelper.Inovar = True
+        Dim janela As New Form
+        Dim ctrl As New MunicipiosCentralMatriculas
+        janela.Controls.Add(ctrl)
+        janela.Show()
+        ctrl.Populate(AnoLetivoCentral, 14, "10.º ano", Sub(l) Return)
+        ctrl.cmbAno_SelectedValueChanged(14, "10.º ano")
+        SessionHelper.Inovar = False
+        NoFormulario(Sub() ctrl.btnNovasCandidaturas.PerformClick(),
             Sub(frm)
                 Assert.Equal("Marta Curso", frm.lblAluno.Text)
                 frm.cmbCurso.SelectedValue = 302
@@ -46,6 +51,7 @@ Public Class JCandidaturasMudancaCursoTests
                 frm.btnEnviar.PerformClick()
                 Assert.Equal({"Candidaturas enviadas com sucesso : 1"}, Mensagens())
             End Sub)
+        janela.Dispose()
 
         Dim naCentral = New CandidaturasController().getCandidaturas(14).Single(Function(c) c.NumeroDeIdentificacao = "345678912")
         Dim linha = Assert.Single(naCentral.LinhasCandidatura)
@@ -54,7 +60,11 @@ Public Class JCandidaturasMudancaCursoTests
 
     <Fact>
     Public Sub RecusaUmAlunoQueJaEstaNaLista()
-        NoFormulario({"345678912"}.ToList(),
+        NoFormulario(Sub()
+                         Dim frm As New JCandidaturasMudancaCurso
+                         frm.PopulateForm({"345678912"}.ToList())
+                         frm.ShowDialog()
+                     End Sub,
             Sub(frm)
                 Assert.Equal({"O aluno já tem uma candidatura na lista."}, Mensagens())
                 Assert.False(frm.btnEnviar.Enabled)

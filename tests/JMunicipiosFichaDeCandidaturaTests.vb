@@ -43,10 +43,6 @@ Public Class JMunicipiosFichaDeCandidaturaTests
         Return form
     End Function
 
-    Private Shared Sub Clica(grid As DataGridView, coluna As Integer, linha As Integer)
-        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(coluna, linha)})
-    End Sub
-
     <Fact>
     Public Sub MostraEGuardaOCabecalhoDeUmaCandidaturaManual()
         Dim cab = NaCentral(Candidatura("CC 30000001", "Ana Luz", LinhaDe(Agrupamento, 1001, 1), LinhaDe(Outro, 1002, 2)))
