@@ -4,10 +4,6 @@
 source "$(dirname "$0")/setup.sh"
 
 program=src/bin/Release/net48/CentralMatriculas.exe
-if [ ! -f "$program" ]; then
-    echo "The program cannot start yet: Form1 is not in the build until every piece it needs exists."
-    exit 1
-fi
 if [ -n "${DISPLAY:-}" ]; then
     mono "$program"
 else
