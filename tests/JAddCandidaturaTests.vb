@@ -28,16 +28,19 @@ Public Class JAddCandidaturaTests
 
     <Fact>
     Public Sub EnviaACandidaturaComAsPreferencias()
-        NaNovaCandidatura(Sub(f)
-                              f.txtNomeAluno.Text = "Eva Vale"
-                              f.txtDocumento.Text = "CC 3131"
-                              f.txtDtnNascimento.Text = "02-03-2013"
-                              f.btnAdicionarPreferencia.PerformClick()
-                              f.btnEnviar.PerformClick()
-                              Assert.Equal({"Candidatura gravada com sucesso"}, Mensagens())
-                          End Sub)
-
-        Assert.Equal(1, atualizacoes)
+        MenuCMTests.NoMenu(Sub(m)
+                               NoDialogo(Of JAddCandidatura)(Sub() m.cmbOpcoes.SelectedIndex = 8,
+                                   Sub(f)
+                                       f.txtNomeAluno.Text = "Eva Vale"
+                                       f.txtDocumento.Text = "CC 3131"
+                                       f.txtDtnNascimento.Text = "02-03-2013"
+                                       f.btnAdicionarPreferencia.PerformClick()
+                                       f.btnEnviar.PerformClick()
+                                       Assert.Equal({"Candidatura gravada com sucesso"}, Mensagens())
+                                   End Sub)
+                               ' The menu's tabs were filled again with it.
+                               Assert.Contains("Eva Vale", MenuCMTests.Candidatos(m).dgMatriculas.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(1).Value)))
+                           End Sub, Agrupamento, 9)
         Dim eva = CentralCandidaturasService.PreparaEEnviaCandidaturasManuaisParaEnvio(Municipio, AnoLetivoCentral, Agrupamento, {9}.ToList()).Single()
         Assert.True(eva.CandidaturaManual)
         Assert.Equal("Eva Vale", eva.NomeAluno)

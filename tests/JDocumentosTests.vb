@@ -11,19 +11,16 @@ Public Class JDocumentosTests
         CentralCandidaturasService.EnviaCandidaturas(Municipio, AnoLetivoCentral, Agrupamento,
             New With {.Nome = "Colocados-315.pdf", .AnoLetivo = AnoLetivoCentral, .Conteudo = Convert.ToBase64String({3, 1, 5})}, "api/ficheiros/Publica", "teste")
 
-        ' As MenuCM.PopulateForm and lblDocs_LinkClicked use it.
-        Dim controller As New FicheirosCandidaturaController()
-        Assert.True(controller.TemDocumentosDisponiveis)
-        NoDialogo(Of JDocumentos)(Sub()
-                                      Dim d As New JDocumentos()
-                                      d.Populate(controller)
-                                      d.ShowDialog()
-                                  End Sub,
-            Sub(d)
-                Assert.Equal("Colocados-315.pdf", d.dgDocumentos.Rows(0).Cells(0).Value)
-                d.dgDocumentos.CurrentCell = d.dgDocumentos.Rows(0).Cells(0)
-                d.btnDescarregar.PerformClick()
-            End Sub)
+        MenuCMTests.NoMenu(Sub(m)
+                               Assert.True(m.lblDocs.Visible)
+                               NoDialogo(Of JDocumentos)(Sub() GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                                                             Invoke(m.lblDocs, {New LinkLabelLinkClickedEventArgs(m.lblDocs.Links(0))}),
+                                   Sub(d)
+                                       Assert.Equal("Colocados-315.pdf", d.dgDocumentos.Rows(0).Cells(0).Value)
+                                       d.dgDocumentos.CurrentCell = d.dgDocumentos.Rows(0).Cells(0)
+                                       d.btnDescarregar.PerformClick()
+                                   End Sub)
+                           End Sub, Agrupamento)
 
         Dim descarregado = IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("DownloadsFolder"), "Colocados-315.pdf")
         Assert.Equal(New Byte() {3, 1, 5}, IO.File.ReadAllBytes(descarregado))

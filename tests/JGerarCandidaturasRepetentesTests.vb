@@ -20,18 +20,12 @@ Public Class JGerarCandidaturasRepetentesTests
         rui.AnoLetivo = AnoLetivoCentral - 1
         Envia(ana, rui)
 
-        ' As MenuCM.AbreRepetentes opens it.
-        NoDialogo(Of JGerarCandidaturasRepetentes)(Sub()
-                                                       Using form As New JGerarCandidaturasRepetentes()
-                                                           form.Populate(9)
-                                                           form.ShowDialog()
-                                                       End Using
-                                                   End Sub,
+        MenuCMTests.NoMenu(Sub(m) NoDialogo(Of JGerarCandidaturasRepetentes)(Sub() m.cmbOpcoes.SelectedIndex = 9,
             Sub(f)
                 Assert.Equal("Ano curricular: 5.º Ano", f.lblAnoCurricular.Text)
                 f.btnGerar.PerformClick()
                 Assert.Equal("Candidaturas de continuação enviadas: 1", f.lblResultado.Text)
-            End Sub)
+            End Sub), Agrupamento, 9)
 
         Dim desteAno = CentralCandidaturasService.PreparaEEnviaCandidaturasManuaisParaEnvio(Municipio, AnoLetivoCentral, Agrupamento, {9}.ToList())
         Assert.Equal({"Rui Rio"}, desteAno.Select(Function(c) c.NomeAluno))

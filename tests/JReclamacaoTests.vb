@@ -18,19 +18,17 @@ Public Class JReclamacaoTests
         ana.NomeEncEduc = "João Serra"
         Envia(ana, Candidatura("CC 313", "Rui Serra", Linha(Agrupamento, 5312, 9)))
 
-        ' MenuCM.cmbAno_SelectedValueChanged opens the dialog only when there are complaints.
         Assert.Single(New ReclamacaoController().Reclamacoes)
 
-        ' MenuCM.MostrarReclamacoes
-        NoDialogo(Of JReclamacao)(Sub()
-                                      Dim f As New JReclamacao()
-                                      f.PopulateForm()
-                                      f.ShowDialog()
-                                  End Sub,
-            Sub(f)
-                Dim linhas = f.dgReclamacoes.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value)))
-                Assert.Equal({"Ana Serra|CC 312|Escola Básica da Serra|Residência do EE|João Serra"}, linhas)
-            End Sub)
+        ' Choosing a year opens the dialog when there are complaints; so does the menu's option.
+        Dim ve As Action(Of JReclamacao) = Sub(f)
+                                               Dim linhas = f.dgReclamacoes.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value)))
+                                               Assert.Equal({"Ana Serra|CC 312|Escola Básica da Serra|Residência do EE|João Serra"}, linhas)
+                                           End Sub
+        MenuCMTests.NoMenu(Sub(m)
+                               MenuCMTests.EscolheAno(m, 9, ve)
+                               NoDialogo(Of JReclamacao)(Sub() m.cmbOpcoes.SelectedIndex = 2, ve)
+                           End Sub, Agrupamento)
     End Sub
 
 End Class

@@ -37,22 +37,17 @@ Public Class frmImportarCandidaturasPortalEscolasTests
         Insere("Escolas_MISI", "Cod_Escola", 5311, "Nome", "Escola Básica do Mar", "Agrup_Id", Agrupamento)
         Insere("CentralCursos", "Codigo", 3, "Nome", "Ensino Básico", "AnoCurricularInicial", 5, "AnoCurricularFinal", 13)
         Dim caminho = Folha()
-        Dim importadas = 0
 
-        ' As MenuCM.ImportarCandidaturas opens it.
-        Dim fr As New frmImportarCandidaturasPortalEscolas()
-        AddHandler fr.CandidaturasImportadas, Sub() importadas += 1
-        fr.AnoCurricular = 9
-        fr.AnoCurricularDescricao = "5.º Ano"
-        fr.candidaturasNoSistema = New List(Of CandidaturaCab)
-        NoDialogo(Of frmImportarCandidaturasPortalEscolas)(Sub() fr.ShowDialog(),
-            Sub(f)
-                Assert.Equal("Ano curricular: 5.º Ano", f.lblAnoCurricular.Text)
-                NoDialogo(Of Form)(Sub() f.btnEscolherFicheiro.PerformClick(), Sub(d) EscolheFicheiro(d, caminho))
-                Assert.Equal("Candidaturas enviadas com sucesso : 1", f.txtResultado.Text)
-            End Sub)
-
-        Assert.Equal(1, importadas)
+        MenuCMTests.NoMenu(Sub(m)
+                               NoDialogo(Of frmImportarCandidaturasPortalEscolas)(Sub() m.cmbOpcoes.SelectedIndex = 1,
+                                   Sub(f)
+                                       Assert.Equal("Ano curricular: 5.º Ano", f.lblAnoCurricular.Text)
+                                       NoDialogo(Of Form)(Sub() f.btnEscolherFicheiro.PerformClick(), Sub(d) EscolheFicheiro(d, caminho))
+                                       Assert.Equal("Candidaturas enviadas com sucesso : 1", f.txtResultado.Text)
+                                   End Sub)
+                               ' The menu's tabs were filled again with it.
+                               Assert.Contains("Lia Mar", MenuCMTests.Candidatos(m).dgMatriculas.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(1).Value)))
+                           End Sub, Agrupamento, 9)
         Assert.Contains(New CandidaturasController().getCandidaturas(9), Function(c) c.NomeAluno = "Lia Mar" AndAlso c.ImportadaDoPortal)
     End Sub
 
