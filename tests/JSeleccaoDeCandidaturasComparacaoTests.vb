@@ -21,12 +21,7 @@ Public Class JSeleccaoDeCandidaturasComparacaoTests
         Envia(Candidatura("CC 1", "Ana", Oferta(1001, "EB da Luz", 2, True), Oferta(1002, "EB do Sol", 1, False)),
               Candidatura("CC 2", "Rui", Oferta(1001, "EB da Luz", 1, False)))
 
-        NoDialogo(Of JSeleccaoDeCandidaturasComparacao)(
-            Sub()
-                Dim f As New JSeleccaoDeCandidaturasComparacao()
-                f.Populate(5)
-                f.ShowDialog()
-            End Sub,
+        MenuCMTests.NoMenu(Sub(m) NoDialogo(Of JSeleccaoDeCandidaturasComparacao)(Sub() m.cmbOpcoes.SelectedIndex = 6,
             Sub(f)
                 Assert.Equal(2, f.cmbOfertas.Items.Count)
                 f.cmbOfertas.SelectedIndex = 0
@@ -38,7 +33,7 @@ Public Class JSeleccaoDeCandidaturasComparacaoTests
                         Dim irmaos = c.dgComparador.Rows.Cast(Of DataGridViewRow).Single(Function(r) r.Cells(0).Value = "Irmãos na escola")
                         Assert.Equal({"Não", "Sim"}, {irmaos.Cells(1).Value, irmaos.Cells(2).Value})
                     End Sub)
-            End Sub)
+            End Sub), Agrupamento, 5)
     End Sub
 
 End Class

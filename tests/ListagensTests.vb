@@ -1,8 +1,8 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Jobs 15 to 17: the lists as MenuCM makes them (Print, then its handler of PodesImprimir reads the
-' PDF), read back with pdftotext.
+' Jobs 15 to 17: the lists MenuCM's options print from the year's applications, read back from the
+' downloads folder with pdftotext.
 Public Class ListagensTests
 
     Private Const Agrupamento As Integer = 152000
@@ -10,22 +10,30 @@ Public Class ListagensTests
     Public Sub New()
         Sessao(Agrupamento)
         Insere("Agrupamentos_MISI", "Cod_Agrupamento", Agrupamento, "Nome_Agrupamento", "Agrupamento de Escolas da Luz")
+        Insere("Escolas_MISI", "Cod_Escola", 1521, "Nome", "EB da Luz", "Agrup_Id", Agrupamento)
+        Insere("Escolas_MISI", "Cod_Escola", 1522, "Nome", "EB do Sol", "Agrup_Id", Agrupamento)
+        Insere("Escolas_MISI", "Cod_Escola", 9991, "Nome", "EB de Fora", "Agrup_Id", 999)
+        Insere("CentralCursos", "Codigo", 3, "Nome", "Básico", "AnoCurricularInicial", 1, "AnoCurricularFinal", 16)
     End Sub
 
-    ''' <summary>Prints as MenuCM does (the handler attached after Print) and gives the PDF's text once PodesImprimir came.</summary>
-    Private Shared Function Imprime(lista As EnsinoBasico.ListaPdf) As String
-        Dim pdf As Byte() = Nothing
-        lista.Print(False)
-        AddHandler lista.PodesImprimir, Sub() pdf = lista.PDF
+    ''' <summary>
+    ''' Picks the option in MenuCM (its dialog of options worked by opcoes) and gives the text of the
+    ''' PDF it sends to the downloads folder once PodesImprimir came through the message loop.
+    ''' </summary>
+    Private Shared Function Imprime(m As MenuCM, indice As Integer, nome As String, Optional opcoes As Action(Of JOpcoesListagemCandidatos) = Nothing) As String
+        Dim ficheiro = IO.Path.GetFullPath(IO.Path.Combine(Configuration.ConfigurationManager.AppSettings("DownloadsFolder"), nome & ".pdf"))
+        IO.File.Delete(ficheiro)
+        If opcoes Is Nothing Then
+            m.cmbOpcoes.SelectedIndex = indice
+        Else
+            NoDialogo(Sub() m.cmbOpcoes.SelectedIndex = indice, opcoes)
+        End If
         Dim limite = Date.Now.AddSeconds(10)
-        While pdf Is Nothing AndAlso Date.Now < limite
+        While Not IO.File.Exists(ficheiro) AndAlso Date.Now < limite
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         End While
-        Assert.NotNull(pdf)
-        Assert.Equal(".pdf", lista.Extensao)
-        Dim ficheiro = IO.Path.GetTempFileName()
-        IO.File.WriteAllBytes(ficheiro, pdf)
+        Assert.True(IO.File.Exists(ficheiro))
         Using p = Process.Start(New ProcessStartInfo("pdftotext", ficheiro & " -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Dim texto = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
@@ -34,24 +42,27 @@ Public Class ListagensTests
         End Using
     End Function
 
+    ''' <summary>A manual application (so the candidates tab lists it) of a pupil who reduces the class.</summary>
     Private Shared Function Cand(nome As String, ParamArray linhas As CandidaturaLinha()) As CandidaturaCab
-        Dim c = Candidatura("CC " & nome.Length & nome(0), nome, linhas)
+        Dim c = Candidatura("CC " & nome.Replace(" ", ""), nome, linhas)
         c.NeeReduzTurma = True
+        c.CandidaturaManual = True
         Return c
     End Function
 
-    Private Shared Function Opcao(agrupamento As Integer, escola As String, ordem As Integer) As CandidaturaLinha
-        Dim l = Linha(agrupamento, 1, 5, ordem)
-        l.NomeEscola = escola
-        l.NomeCurso = "Básico"
+    Private Shared Function Opcao(agrupamento As Integer, escola As Integer, ordem As Integer, Optional ano As Integer = 5) As CandidaturaLinha
+        Dim l = Linha(agrupamento, escola, ano, ordem)
+        l.CodigoCurso = 3
         Return l
     End Function
 
     <Fact>
     Public Sub ListaRedutoresUmaLinhaPorCandidatoEmPaginasSeguidas()
-        Dim l = Enumerable.Range(1, 45).Select(Function(i) Cand("Aluno " & i.ToString("00"), Opcao(Agrupamento, "EB da Luz", 2), Opcao(999, "EB de Fora", 1))).ToList()
+        Dim l = Enumerable.Range(1, 45).Select(Function(i) Cand("Aluno " & i.ToString("00"), Opcao(Agrupamento, 1521, 2), Opcao(999, 9991, 1))).ToArray()
+        Envia(l)
+        Dim texto As String = Nothing
 
-        Dim texto = Imprime(New EnsinoBasico.MLR(l, Agrupamento, "1.º Ano"))
+        MenuCMTests.NoMenu(Sub(m) texto = Imprime(m, 3, "ListaDeCandidatosRedutores"), Agrupamento, 5)
 
         Assert.Contains("Lista de candidatos redutores de turma", texto)
         Assert.Contains("Agrupamento 152000 - Agrupamento de Escolas da Luz | 1.º Ano", texto)
@@ -64,28 +75,24 @@ Public Class ListagensTests
 
     <Fact>
     Public Sub ListaCandidatosComAsOpcoesEscolhidas()
-        Dim portal = Cand("Ana Portal", Opcao(Agrupamento, "EB da Luz", 1), Opcao(999, "EB de Fora", 2))
+        ' The 5th year (code 9): the other lists' applications are of the 1st.
+        Dim portal = Cand("Ana Portal", Opcao(Agrupamento, 1521, 1, 9), Opcao(999, 9991, 2, 9))
         portal.ImportadaDoPortal = True
+        portal.IdMatriculaDoPortal = "P-152"
         portal.CandidaturaTardia = True
-        Dim l = New List(Of CandidaturaCab) From {portal, Cand("Rui Continua", Opcao(Agrupamento, "EB do Sol", 1), Opcao(Agrupamento, "EB da Luz", 2))}
-        Dim opcoes As Boolean() = Nothing
+        Envia(portal, Cand("Rui Continua", Opcao(Agrupamento, 1522, 1, 9), Opcao(Agrupamento, 1521, 2, 9)))
         Dim texto As String = Nothing
+        Dim semColuna As String = Nothing
 
-        NoDialogo(Of JOpcoesListagemCandidatos)(
-            Sub()
-                Dim fr As New JOpcoesListagemCandidatos()
-                fr.Populate(Sub(doPortal, deContinuacao, de1Opcao, excluirTardia, incluirColunaTardia)
-                                opcoes = {doPortal, deContinuacao, de1Opcao, excluirTardia, incluirColunaTardia}
-                                texto = Imprime(New EnsinoBasico.MLC(l, Agrupamento, "1.º Ano", incluirColunaTardia))
-                            End Sub)
-                fr.ShowDialog()
-            End Sub,
-            Sub(f)
-                f.ckbColunaTardia.Checked = True
-                f.btnImprimir.PerformClick()
-            End Sub)
+        ' The boxes left as they open (portal and continuation, every option, late ones too), with the late column.
+        MenuCMTests.NoMenu(Sub(m)
+                               texto = Imprime(m, 4, "ListaDeCandidatos", Sub(f)
+                                                                              f.ckbColunaTardia.Checked = True
+                                                                              f.btnImprimir.PerformClick()
+                                                                          End Sub)
+                               semColuna = Imprime(m, 4, "ListaDeCandidatos", Sub(f) f.btnImprimir.PerformClick())
+                           End Sub, Agrupamento, 9)
 
-        Assert.Equal({True, True, False, False, True}, opcoes)
         ' One part per offer of the group, its candidates by preference.
         Assert.Contains("EB da Luz - Básico", texto)
         Assert.Contains("EB do Sol - Básico", texto)
@@ -95,7 +102,7 @@ Public Class ListagensTests
         Assert.Contains("Tardia", texto)
         Assert.Contains("Portal", texto)
         Assert.Contains("Continuação", texto)
-        Assert.DoesNotContain("Tardia", Imprime(New EnsinoBasico.MLC(l, Agrupamento, "1.º Ano", False)))
+        Assert.DoesNotContain("Tardia", semColuna)
     End Sub
 
     <Fact>
@@ -105,9 +112,12 @@ Public Class ListagensTests
         sai.LinhasCandidatura(1).CodigoMunicipio = 106
         Dim entra = Candidatura("CC 2", "Rui Entra", Linha(171000, 2, 5, 1), Linha(Agrupamento, 1, 5, 2))
         entra.LinhasCandidatura(0).CodigoMunicipio = 106
-        Dim x As New CandidaturasInterMunicipaisController(New List(Of CandidaturaCab) From {sai, entra}, Municipio, Agrupamento)
+        sai.CandidaturaManual = True
+        entra.CandidaturaManual = True
+        Envia(sai, entra)
+        Dim texto As String = Nothing
 
-        Dim texto = Imprime(New MLIM(x))
+        MenuCMTests.NoMenu(Sub(m) texto = Imprime(m, 5, "ListaDeCandidatosNoutrosMunicipios"), Agrupamento, 5)
 
         Assert.Contains("Lista de candidatos noutros municípios", texto)
         Assert.Contains("Ano letivo " & AnoLetivoCentral & "/" & (AnoLetivoCentral + 1), texto)
