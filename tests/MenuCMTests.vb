@@ -71,7 +71,6 @@ Public Class MenuCMTests
         lia.IdMatriculaDoPortal = "P-2511"
         rui.IdMatriculaDoPortal = "P-2521"
         Envia(lia, rui, Candidatura("791250001", "Ana Cedro", Oferta(1251)), Candidatura("791250002", "Eva Sai", Linha(179250, 4001, Ano)))
-        CentralCandidaturasService.EnviaCandidaturas(Municipio, AnoLetivoCentral, DoForm1, New LogCandidaturas With {.CodAnoCurricular = Ano, .AnoLetivo = AnoLetivoCentral.ToString()}, "api/candidaturas/RecebeLog", "teste")
     End Sub
 
     Private Shared Function Oferta(escola As Integer) As CandidaturaLinha
@@ -94,7 +93,9 @@ Public Class MenuCMTests
     Public Sub OAnoEncheOsSeparadoresEAsOfertas()
         NoMenu(Sub(m)
                    Assert.Equal({"Lia Cedro,Rui Pinho", "Ana Cedro", "Eva Sai"}, Nomes(m, "Lia Cedro", "Rui Pinho", "Ana Cedro", "Eva Sai"))
-                   Assert.StartsWith("Última importação a ", Candidatos(m).lblAviso.Text)
+                   ' The year's import notice as the central has it (CandidaturasControllerTests logs an import of this year).
+                   Assert.Equal(New CandidaturasController().getLastImportDate(Ano), Candidatos(m).lblAviso.Text)
+                   Assert.NotEqual("", Candidatos(m).lblAviso.Text)
                    Assert.True(m.PAFuncionalidades.Enabled)
                    Dim ofertas = m.cmbOfertas.Items.Cast(Of Object).Select(Function(o) m.cmbOfertas.GetItemText(o)).ToList()
                    Assert.Equal("<Todas as ofertas>", ofertas(0))
