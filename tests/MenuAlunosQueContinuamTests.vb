@@ -99,17 +99,16 @@ Public Class MenuAlunosQueContinuamTests
 
     <Fact>
     Public Sub FundeComACandidaturaDoPortalEscolhida()
-        ' As JExclusaoDaSeriacao's "Fundir" opens it, with the continuation application.
         Dim continuacao = Original("Caio")
-        Dim fundida As CandidaturaCab = Nothing
-        Using p As New JPesquisaCandidaturaPortal
-            p.Populate(continuacao, Sub(c) fundida = c)
-            p.Show()
-            ' Only the pupil's portal application is offered.
-            Assert.Equal("P-13", Assert.Single(p.dgCandidaturas.Rows.Cast(Of DataGridViewRow)).Cells(p.dgtIdPortal.Index).Value)
-            p.dgCandidaturas.CurrentCell = p.dgCandidaturas.Rows(0).Cells(0)
-            p.btnFundir.PerformClick()
-        End Using
+        NoDialogo(Of JExclusaoDaSeriacao)(Sub() Edita("Caio"),
+            Sub(d) NoDialogo(Of JPesquisaCandidaturaPortal)(Sub() d.btFundir.PerformClick(),
+                Sub(p)
+                    ' Only the pupil's portal application is offered.
+                    Assert.Equal("P-13", Assert.Single(p.dgCandidaturas.Rows.Cast(Of DataGridViewRow)).Cells(p.dgtIdPortal.Index).Value)
+                    p.dgCandidaturas.CurrentCell = p.dgCandidaturas.Rows(0).Cells(0)
+                    p.btnFundir.PerformClick()
+                End Sub))
+        Dim fundida = Assert.Single(ctrl.GetCandidaturasCarregadas(), Function(c) c.NumeroDeIdentificacao = "790000003")
         Assert.Equal("P-13", fundida.IdMatriculaDoPortal)
         Assert.Equal(1999, NaCentral(fundida.Id).CodigoEscolaAnoAnterior)
         Assert.Equal(0, NaCentral(continuacao.Id).Id)

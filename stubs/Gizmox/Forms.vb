@@ -31,6 +31,32 @@ Namespace Gizmox.WebGUI.Forms
             MyBase.OnFormClosed(e)
             RaiseEvent FormClosed(Me, New FormClosedEventArgs(e.CloseReason))
         End Sub
+
+        Private emDialogo As Boolean
+        Private descartarNoFim As Boolean
+
+        ''' <summary>
+        ''' Modal, as in Windows Forms. Visual WebGUI's returns at once, so the program may close and
+        ''' dispose a dialog from inside another one it opened; that dispose waits until this
+        ''' dialog's loop has ended (Mono's loop never ends on a form disposed inside it).
+        ''' </summary>
+        Public Shadows Function ShowDialog() As System.Windows.Forms.DialogResult
+            emDialogo = True
+            Try
+                Return MyBase.ShowDialog()
+            Finally
+                emDialogo = False
+                If descartarNoFim Then Dispose()
+            End Try
+        End Function
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso emDialogo Then
+                descartarNoFim = True
+                Return
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
     End Class
 
     Public Class UserControl
