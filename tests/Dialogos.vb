@@ -46,6 +46,11 @@ Public Module Dialogos
         GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(coluna, linha)})
     End Sub
 
+    ''' <summary>A click on the link's first link, as the link label raises it.</summary>
+    Public Sub ClicaLink(link As LinkLabel)
+        GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
+    End Sub
+
     ''' <summary>The texts of the message windows open now.</summary>
     Public Function Mensagens() As List(Of String)
         Return Application.OpenForms.OfType(Of EnsinoBasico.MyMsg)().Select(Function(m) m.Texto).ToList()

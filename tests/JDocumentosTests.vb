@@ -13,8 +13,7 @@ Public Class JDocumentosTests
 
         MenuCMTests.NoMenu(Sub(m)
                                Assert.True(m.lblDocs.Visible)
-                               NoDialogo(Of JDocumentos)(Sub() GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                                                             Invoke(m.lblDocs, {New LinkLabelLinkClickedEventArgs(m.lblDocs.Links(0))}),
+                               NoDialogo(Of JDocumentos)(Sub() ClicaLink(m.lblDocs),
                                    Sub(d)
                                        Assert.Equal("Colocados-315.pdf", d.dgDocumentos.Rows(0).Cells(0).Value)
                                        d.dgDocumentos.CurrentCell = d.dgDocumentos.Rows(0).Cells(0)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
@@ -126,7 +125,7 @@ Public Class JMunicipiosFichaDeCandidaturaTests
         Using form = Abre(New CandidaturasController().getCandidaturaByID(cab.Id))
             Assert.True(form.lblRTP.Visible)
             form.lblRTP.Links(0).Enabled = True
-            GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form.lblRTP, {New LinkLabelLinkClickedEventArgs(form.lblRTP.Links(0))})
+            ClicaLink(form.lblRTP)
         End Using
         Assert.Equal({1, 2, 3, 4}, IO.File.ReadAllBytes(IO.Path.Combine(pasta, "rtp-teste.pdf")))
     End Sub

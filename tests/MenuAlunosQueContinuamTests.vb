@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
@@ -53,8 +52,7 @@ Public Class MenuAlunosQueContinuamTests
 
     ''' <summary>A click on the edit cell of the pupil's row, as the grid raises it.</summary>
     Private Sub Edita(nome As String)
-        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).
-            Invoke(ctrl.DG, {New DataGridViewCellEventArgs(ctrl.dgtEditar.Index, Fila(nome).Index)})
+        Clica(ctrl.DG, ctrl.dgtEditar.Index, Fila(nome).Index)
     End Sub
 
     Private Function NaCentral(id As Integer) As CandidaturaCab
