@@ -249,7 +249,8 @@ Namespace Gizmox.WebGUI.Forms
 
     ''' <summary>
     ''' Visual WebGUI's upload dialog: the chosen files arrive in Files and FileOk is raised. On
-    ''' the desktop the chosen file is used where it lies.
+    ''' the desktop the chosen file is used where it lies. The dialog opens in the working folder
+    ''' (Mono's would start in a remembered folder that may not exist, and stop on a message).
     ''' </summary>
     Public Class OpenFileDialog
         Inherits System.ComponentModel.Component
@@ -259,7 +260,7 @@ Namespace Gizmox.WebGUI.Forms
         Public Event FileOk As System.ComponentModel.CancelEventHandler
 
         Public Function ShowDialog() As System.Windows.Forms.DialogResult
-            Using dialog As New System.Windows.Forms.OpenFileDialog With {.Title = Title, .Filter = Filter}
+            Using dialog As New System.Windows.Forms.OpenFileDialog With {.Title = Title, .Filter = Filter, .InitialDirectory = Environment.CurrentDirectory}
                 Dim result = dialog.ShowDialog()
                 Files.Clear()
                 If result = System.Windows.Forms.DialogResult.OK Then
