@@ -19,7 +19,6 @@ Public Class JMudancaDeEscolaEmMass
         Next
         Dim dt As New DataTable
         dt.SetStructure()
-        dt.Rows.Add(0, "<Escola>")
         CentralCandidaturasService.DaEscolaAgrupamento(SharedFunctions.GetCodAgrupamento()).ForEach(Sub(x) dt.Rows.Add(x.Cod_Escola, x.Nome))
         cmbEscola.SetDataSource(dt)
         cmbEscola.SelectedIndex = 0

@@ -58,6 +58,13 @@ Public Class JMunicipiosFichaDeCandidaturaTests
             Assert.True(New CandidaturasController().getCandidaturaByID(cab.Id).Repetente)
             Assert.Same(cab, atualizadas.Single())
             Assert.Contains("Candidatura atualizada com sucesso.", Mensagens())
+
+            ' Form1's user, not Inovar's, defers the entry of a 1st-year application: its lines go to pre-school.
+            Assert.False(SessionHelper.Inovar)
+            Assert.True(form.btnAdiarIngresso.Visible)
+            form.btnAdiarIngresso.PerformClick()
+            Responde("Sim")
+            Assert.Equal({4, 4}, New CandidaturasController().getCandidaturaByID(cab.Id).LinhasCandidatura.Select(Function(l) l.AnoCurricular))
         End Using
     End Sub
 

@@ -117,6 +117,9 @@ Public Class MenuAlunosQueContinuamTests
         Dim ana = Original("Ana").Id, bia = Original("Bia").Id
         NoDialogo(Of JMudancaDeEscolaEmMass)(Sub() ctrl.AbreMudancaDeEscola(),
             Sub(f)
+                Dim escolas = f.cmbEscola.Items.Cast(Of Object).Select(Function(i) f.cmbEscola.GetItemText(i)).ToList()
+                Assert.Equal({"<Escola>"}, escolas.Where(Function(n) n = "<Escola>"))
+                Assert.Equal("<Escola>", escolas.First())
                 f.dgCandidaturas.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(f.dgtNome.Index).Value) = "Ana").Cells(f.dgcEscolher.Index).Value = True
                 f.cmbEscola.SelectedValue = 2002
                 f.btnMudar.PerformClick()

@@ -261,6 +261,8 @@ Public Class Servidor
             If linha.AnoLetivo = 0 Then linha.AnoLetivo = nova.AnoLetivo
             If linha.CodigoMunicipio = 0 Then linha.CodigoMunicipio = nova.CodigoMunicipio
             If linha.DisciplinasDesejadas Is Nothing Then linha.DisciplinasDesejadas = New List(Of String)
+            ' EhSuperior: the line is for the 1st year (code 5), whose entry AdiarIngresso defers.
+            linha.EhSuperior = linha.AnoCurricular = 5
         Next
 
         Dim mensagem As String
@@ -326,6 +328,7 @@ Public Class Servidor
         Dim c = estado.Candidaturas.FirstOrDefault(Function(x) TemLinha(x, Function(l) l.Id = nova.Id))
         If c Is Nothing Then Return NaoEncontrado("Linha de candidatura inexistente.")
         If nova.DisciplinasDesejadas Is Nothing Then nova.DisciplinasDesejadas = New List(Of String)
+        nova.EhSuperior = nova.AnoCurricular = 5
         c.LinhasCandidatura(c.LinhasCandidatura.FindIndex(Function(l) l.Id = nova.Id)) = nova
         Grava()
         Return Ok("Linha atualizada com sucesso")
@@ -471,12 +474,13 @@ Public Class Servidor
         Return Ok(True)
     End Function
 
-    ''' <summary>Deferred entry: the lines for the 1st year (code 5) become pre-school for 6-year-olds (code 4).</summary>
+    ''' <summary>Deferred entry: the lines for the 1st year (code 5) become pre-school for 6-year-olds (code 4), no longer EhSuperior.</summary>
     Private Function AdiarIngresso(pedido As Pedido) As Resposta
         Dim c = Candidatura(pedido.CabecalhoInteiro("id"))
         If c Is Nothing Then Return NaoEncontrado("Candidatura inexistente.")
         For Each linha In c.LinhasCandidatura.Where(Function(l) l.AnoCurricular = 5)
             linha.AnoCurricular = 4
+            linha.EhSuperior = False
         Next
         c.JustificacaoDaExclusao = MensagemAdiamento
         Grava()
