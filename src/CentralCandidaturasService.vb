@@ -59,7 +59,7 @@ Public Class CentralCandidaturasService
     End Function
 
     ''' <summary>The central's answer read as T; Nothing when the request failed or the answer is not a T.</summary>
-    Private Shared Function Le(Of T As New)(request As RestRequest) As T
+    Friend Shared Function Le(Of T As New)(request As RestRequest) As T
         Return New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of T)(request).Data
     End Function
 
@@ -175,7 +175,7 @@ Public Class CentralCandidaturasService
     ''' <summary>The curricular years applications are made for, after an entry for none (code 0).</summary>
     Public Shared Function AnosCurricularesV2() As List(Of Tuple(Of Integer, String))
         Dim anos = New List(Of Tuple(Of Integer, String)) From {Tuple.Create(0, "<Ano curricular>")}
-        anos.AddRange(Listas.AnosCurricularesV2().Where(Function(a) {1, 5, 9, 11, 14}.Contains(a.Item1)))
+        anos.AddRange(Listas.AnosCurricularesV2().Where(Function(a) SharedFunctions.niveis.Contains(a.Item1)))
         Return anos
     End Function
 

@@ -18,7 +18,7 @@ Public Class FicheirosCandidaturaController
     Public Sub New()
         Dim request As New RestRequest($"api/ficheiros/GetLista/{SharedFunctions.GetCodAgrupamento()}/{SharedFunctions.GetAnoLetivoCentral()}", Method.GET)
         request.AddCentralHeaders()
-        Documentos = If(New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of List(Of Documento))(request).Data, New List(Of Documento))
+        Documentos = If(CentralCandidaturasService.Le(Of List(Of Documento))(request), New List(Of Documento))
     End Sub
 
     Public ReadOnly Property TemDocumentosDisponiveis As Boolean

@@ -17,10 +17,7 @@ Public Class JMudancaDeEscolaEmMass
             dgCandidaturas.Rows.Add(False, c.NomeAluno, c.NumeroDeIdentificacao, If(linha Is Nothing, "", linha.NomeEscola))
             dgCandidaturas.LastRow.Tag = c
         Next
-        Dim dt As New DataTable
-        dt.SetStructure()
-        CentralCandidaturasService.DaEscolaAgrupamento(SharedFunctions.GetCodAgrupamento()).ForEach(Sub(x) dt.Rows.Add(x.Cod_Escola, x.Nome))
-        cmbEscola.SetDataSource(dt)
+        cmbEscola.SetDataSource(CentralCandidaturasService.DaEscolaAgrupamento(SharedFunctions.GetCodAgrupamento()), "Cod_Escola", "Nome")
         cmbEscola.SelectedIndex = 0
     End Sub
 

@@ -13,7 +13,7 @@ Public Class ReclamacaoController
     Public Sub New()
         Dim request As New RestRequest($"api/reclamacao/GetReclamacoes/{SharedFunctions.GetCodAgrupamento()}/{SharedFunctions.GetAnoLetivoCentral()}", Method.GET)
         request.AddCentralHeaders()
-        Reclamacoes = New RestClient(SharedFunctions.GetUrlCentral()).Execute(Of List(Of CandidaturaCab))(request).Data
+        Reclamacoes = CentralCandidaturasService.Le(Of List(Of CandidaturaCab))(request)
     End Sub
 
 End Class

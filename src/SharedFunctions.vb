@@ -33,8 +33,8 @@ Public Module SharedFunctions
     Private configuracaoLida As ConfiguracaoCentral
     Private ReadOnly processosOcultos As New HashSet(Of String)
 
-    ''' <summary>The first curricular year of each level, from pre-school to secondary.</summary>
-    Private ReadOnly niveis As Integer() = {1, 5, 9, 11, 14}
+    ''' <summary>The first curricular year of each level, from pre-school to secondary: the years applications are made for.</summary>
+    Friend ReadOnly niveis As Integer() = {1, 5, 9, 11, 14}
 
     Public Function GetCodAgrupamento() As Integer
         Return SessionHelper.CodigoAgrupamento
@@ -61,7 +61,7 @@ Public Module SharedFunctions
         If configuracaoLida Is Nothing AndAlso Not CentralNaoConfigurada() Then
             Dim request As New RestRequest("api/configuracao", Method.GET)
             request.AddCentralHeaders()
-            configuracaoLida = New RestClient(GetUrlCentral()).Execute(Of ConfiguracaoCentral)(request).Data
+            configuracaoLida = CentralCandidaturasService.Le(Of ConfiguracaoCentral)(request)
         End If
         Return If(configuracaoLida, New ConfiguracaoCentral)
     End Function
