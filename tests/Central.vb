@@ -30,6 +30,14 @@ Public Module Central
         Return New CandidaturaLinha With {.CodigoAgrupamento = agrupamento, .CodigoEscola = escola, .AnoCurricular = anoCurricular, .OrdemPreferencia = ordem, .CodigoMunicipio = Municipio}
     End Function
 
+    ''' <summary>A line of the 5th year (code 5) for the course 7, "Ensino Básico".</summary>
+    Public Function LinhaDe(agrupamento As Integer, escola As Integer, ordem As Integer) As CandidaturaLinha
+        Dim l = Linha(agrupamento, escola, 5, ordem)
+        l.CodigoCurso = 7
+        l.NomeCurso = "Ensino Básico"
+        Return l
+    End Function
+
     ''' <summary>Sends the applications as the program sends them; the central's answer for each.</summary>
     Public Function Envia(ParamArray candidaturas As CandidaturaCab()) As Dictionary(Of String, String)
         Return CentralCandidaturasService.EnviaCandidaturasV2(Municipio, SessionHelper.CodigoAgrupamento, candidaturas.ToList(), AnoLetivoCentral, "teste", Nothing)

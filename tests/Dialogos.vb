@@ -51,6 +51,14 @@ Public Module Dialogos
         GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))})
     End Sub
 
+    ''' <summary>Types the path into the file dialog (Mono's own form) and opens it.</summary>
+    Public Sub EscolheFicheiro(dialogo As Form, caminho As String)
+        For Each caixa In Todos(Of ComboBox)(dialogo).Where(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+            caixa.Text = caminho
+        Next
+        Todos(Of Button)(dialogo).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+    End Sub
+
     ''' <summary>The texts of the message windows open now.</summary>
     Public Function Mensagens() As List(Of String)
         Return Application.OpenForms.OfType(Of EnsinoBasico.MyMsg)().Select(Function(m) m.Texto).ToList()

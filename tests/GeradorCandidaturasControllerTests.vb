@@ -26,19 +26,23 @@ Public Class GeradorCandidaturasControllerTests
     ''' is his grandmother, who lives elsewhere; Teo applies for the 10th year only.
     ''' </summary>
     Private Shared Function Folha(estadoDaAna As String) As String
-        Dim caminho = IO.Path.Combine(IO.Path.GetTempPath(), "portal-" & Guid.NewGuid().ToString() & ".xlsx")
-        Using livro As New XLWorkbook()
-            Dim planilha = livro.Worksheets.Add("Candidaturas")
-            Dim registos As String()() = {
+        Return EscreveFolha({
                 colunas,
                 New String() {"P-1", estadoDaAna, "Não", "Pai", "João Rio", "Rua A 1", "Ana Rio", "Cartão de Cidadão", "12345678", "2015-03-02", "Rua A 1",
                  "5201", "Escola Básica do Rio", "Básico", "5", "7777", "escola basica do monte", "Básico", "5", "8888", "Colégio da Ponte", "Básico", "5", "", "", "", ""},
                 New String() {"P-2", "Ativa", "Não", "Avó", "Maria Longe", "Avenida do Norte 99, Porto", "Rui Longe", "Passaporte", "X1", "2015-06-07", "Rua B 2",
                  "5201", "Escola Básica do Rio", "Básico", "5", "", "", "", "", "", "", "", "", "", "", "", ""},
                 New String() {"P-3", "Ativa", "Não", "Mãe", "Lia Alto", "Rua E 5", "Teo Alto", "Cartão de Cidadão", "87654321", "2009-01-02", "Rua E 5",
-                 "5203", "Escola Secundária do Alto", "Secundário", "10", "", "", "", "", "", "", "", "", "", "", "", ""}}
+                 "5203", "Escola Secundária do Alto", "Secundário", "10", "", "", "", "", "", "", "", "", "", "", "", ""}})
+    End Function
+
+    ''' <summary>The portal's spreadsheet with these rows (the first one the column names), in a new file; its path.</summary>
+    Friend Shared Function EscreveFolha(registos As String()()) As String
+        Dim caminho = IO.Path.Combine(IO.Path.GetTempPath(), "portal-" & Guid.NewGuid().ToString() & ".xlsx")
+        Using livro As New XLWorkbook()
+            Dim planilha = livro.Worksheets.Add("Candidaturas")
             For r = 0 To registos.Length - 1
-                For c = 0 To colunas.Length - 1
+                For c = 0 To registos(r).Length - 1
                     planilha.Cell(r + 1, c + 1).SetValue(registos(r)(c))
                 Next
             Next

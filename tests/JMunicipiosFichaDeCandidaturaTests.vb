@@ -21,13 +21,6 @@ Public Class JMunicipiosFichaDeCandidaturaTests
         FechaMensagens()
     End Sub
 
-    Private Shared Function LinhaDe(agrupamento As Integer, escola As Integer, ordem As Integer) As CandidaturaLinha
-        Dim l = Linha(agrupamento, escola, 5, ordem)
-        l.CodigoCurso = 7
-        l.NomeCurso = "Ensino Básico"
-        Return l
-    End Function
-
     ''' <summary>Sends the application and reads it back by its id, as the candidates' tab does.</summary>
     Private Shared Function NaCentral(cab As CandidaturaCab) As CandidaturaCab
         Envia(cab)
@@ -112,13 +105,7 @@ Public Class JMunicipiosFichaDeCandidaturaTests
         Dim ficheiro = IO.Path.Combine(IO.Path.GetTempPath(), "rtp-teste.pdf")
         IO.File.WriteAllBytes(ficheiro, {1, 2, 3, 4})
         Using form = Abre(cab)
-            NoDialogo(Of Form)(Sub() form.CKBReduzTurma.Checked = True,
-                               Sub(dialogo)
-                                   For Each caixa In Todos(Of ComboBox)(dialogo).Where(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
-                                       caixa.Text = ficheiro
-                                   Next
-                                   Todos(Of Button)(dialogo).First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
-                               End Sub)
+            NoDialogo(Of Form)(Sub() form.CKBReduzTurma.Checked = True, Sub(dialogo) EscolheFicheiro(dialogo, ficheiro))
             Assert.True(form.CKBReduzTurma.Checked AndAlso form.lblRTP.Visible)
             form.btnGuardar.PerformClick()
         End Using

@@ -47,13 +47,6 @@ Public Class MunicipiosCentralMatriculasTests
         janela.Dispose()
     End Sub
 
-    Private Shared Function LinhaDe(agrupamento As Integer, escola As Integer, ordem As Integer) As CandidaturaLinha
-        Dim l = Linha(agrupamento, escola, 5, ordem)
-        l.CodigoCurso = 7
-        l.NomeCurso = "Ensino Básico"
-        Return l
-    End Function
-
     Private Function Nomes() As String()
         Return ctrl.dgMatriculas.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(ctrl.dgtNome.Index).Value)).ToArray()
     End Function

@@ -1,5 +1,4 @@
 Imports CentralMatriculas
-Imports ClosedXML.Excel
 Imports InovarSisoDal.CentralCandidaturas
 
 ' Job 13 through its form: the user picks the portal's spreadsheet and the applications go to the central.
@@ -8,28 +7,11 @@ Public Class frmImportarCandidaturasPortalEscolasTests
     Private Const Agrupamento As Integer = 172311
 
     Private Shared Function Folha() As String
-        Dim caminho = IO.Path.Combine(IO.Path.GetTempPath(), "portal-" & Guid.NewGuid().ToString() & ".xlsx")
-        Using livro As New XLWorkbook()
-            Dim registos As String()() = {
+        Return GeradorCandidaturasControllerTests.EscreveFolha({
                 New String() {"N Processo", "Estado Atual da Matricula", "Nome Completo Aluno", "Tipo Documento", "Nr de Documento", "Nascimento Aluno",
                               "Codigo Escola DGRHE 1", "Nome Escola 1", "Nivel Ensino 1", "Ano Tipo Grau 1"},
-                New String() {"P-31", "Ativa", "Lia Mar", "Cartão de Cidadão", "31313131", "2015-03-02", "5311", "Escola Básica do Mar", "Básico", "5"}}
-            Dim planilha = livro.Worksheets.Add("Candidaturas")
-            For r = 0 To registos.Length - 1
-                For c = 0 To registos(r).Length - 1
-                    planilha.Cell(r + 1, c + 1).SetValue(registos(r)(c))
-                Next
-            Next
-            livro.SaveAs(caminho)
-        End Using
-        Return caminho
+                New String() {"P-31", "Ativa", "Lia Mar", "Cartão de Cidadão", "31313131", "2015-03-02", "5311", "Escola Básica do Mar", "Básico", "5"}})
     End Function
-
-    ''' <summary>Types the path into the file dialog (Mono's own form) and opens it.</summary>
-    Private Shared Sub EscolheFicheiro(dialogo As Form, caminho As String)
-        Todos(Of ComboBox)(dialogo).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = caminho
-        Todos(Of Button)(dialogo).First(Function(b) b.Text.Contains("Open")).PerformClick()
-    End Sub
 
     <Fact>
     Public Sub ImportaAFolhaEscolhidaEAvisaOMenu()
