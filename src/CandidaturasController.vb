@@ -323,9 +323,8 @@ Public Class CandidaturasController
         For Each componente In candidatura.LinhasCandidatura.Where(Function(x) x.CodigoEscola = codigoEscola)
             componente.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.INFLUENTE
         Next
-        ' The year is taken from the first line for this school, not from idAno. If no line has
-        ' this school, FirstOrDefault returns Nothing and this line throws.
-        Dim anoCurricular = candidatura.LinhasCandidatura.FirstOrDefault(Function(x) x.CodigoEscola = codigoEscola).AnoCurricular
+        ' The year is idAno, as in the other area methods, whatever years the school's lines have.
+        Dim anoCurricular = idAno
         Dim nivel = ConverteAnosEmNivel(anoCurricular)
         Dim strURL = "/api/areasinfluencia/SetAreaInfluenciaTrabalhoEE"
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, anoCurricular, nivel) Then
@@ -574,7 +573,8 @@ Public Class CandidaturasController
         Return justificacao = GetTextoAdiamento()
     End Function
     Shared Sub UpdateAbono(idPortal As String, abono As Integer)
-        Dim strCompleto = SharedFunctions.GetUrlCentral & "/" & String.Format("/api/candidaturas/UpdateEscalao/{0}/{1}", idPortal, abono)
+        If SharedFunctions.CentralNaoConfigurada Then Return
+        Dim strCompleto = SharedFunctions.GetUrlCentral & "/" & String.Format("api/candidaturas/UpdateEscalao/{0}/{1}", idPortal, abono)
         Dim objwsClient As RestClient = New RestClient(strCompleto)
         Dim objRQ As RestRequest = New RestRequest(Method.[GET])
         objRQ.AddCentralHeaders

@@ -40,6 +40,7 @@ Public Class CandidaturasMudancaCursoController
         CodigoInternoCurso = cursoDestino.Codigo_Interno
         'mapear para as candidaturas
         Candidatura = New InovarSisoDal.CentralCandidaturas.CandidaturaCab()
+        Candidatura.CodigoMunicipio = CodigoMunicipio
 
         Candidatura.PkAluno = ra.Pk_IdentAluno
         Candidatura.NumeroDeIdentificacao = CStr(ra.NFiscal)

@@ -212,7 +212,7 @@ Public Class CentralCandidaturasService
         Dim escolas As New List(Of Escolas_Misi) From {New Escolas_Misi With {.Nome = "<Escola>"}}
         If codigoAgrupamento = 999999 Then
             escolas.AddRange(DALMISI.DB.Select().From(EscolasPrivado_Misi.Schema).ExecuteAsCollection(Of EscolasPrivado_MisiCollection)().
-                             Select(Function(p) New Escolas_Misi With {.Cod_Escola = CInt(p.Codigo), .Nome = p.Designacao}))
+                             Select(Function(p) New Escolas_Misi With {.Cod_Escola = Extensions.CInteger(p.Codigo), .Nome = p.Designacao}))
         Else
             escolas.AddRange(DALMISI.DB.Select().From(Escolas_Misi.Schema).Where(Escolas_Misi.Columns.Agrup_Id).IsEqualTo(codigoAgrupamento).ExecuteAsCollection(Of Escolas_MisiCollection)())
         End If

@@ -424,7 +424,7 @@ Public Class ImportadorXLSX
 
 
             'certificamos que o processo já foi importado e que a informação nas escolas não mudou
-            If match IsNot Nothing AndAlso match.Hash = currentHash AndAlso match.HashLinhas.All(Function(x) x.Hash = HashLinhas(x.Ordem)) AndAlso match.HashLinhas.Count = HashLinhas.Count Then
+            If match IsNot Nothing AndAlso match.Hash = currentHash AndAlso match.HashLinhas.All(Function(x) HashLinhas.ContainsKey(x.Ordem) AndAlso x.Hash = HashLinhas(x.Ordem)) AndAlso match.HashLinhas.Count = HashLinhas.Count Then
 
                 Continue For
             End If
@@ -839,8 +839,8 @@ Public Class ImportadorXLSX
                             End If
                         End If
                         If Not selectedEscolaPrivadaAnterior.IsNew Then
-                            InfoMatricula.codigoAgrupamentoAnterior = Convert.ToInt32(selectedEscolaPrivadaAnterior.Codigo)
-                            InfoMatricula.codigoEscolaAnterior = Convert.ToInt32(selectedEscolaPrivadaAnterior.Codigo)
+                            InfoMatricula.codigoAgrupamentoAnterior = CInteger(selectedEscolaPrivadaAnterior.Codigo)
+                            InfoMatricula.codigoEscolaAnterior = CInteger(selectedEscolaPrivadaAnterior.Codigo)
                         Else
                             InfoMatricula.codigoAgrupamentoAnterior = tupDoc.Item4
                             InfoMatricula.codigoEscolaAnterior = tupDoc.Item3

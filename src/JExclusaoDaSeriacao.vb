@@ -55,8 +55,8 @@ Public Class JExclusaoDaSeriacao
 
     Private Sub btnGuardar_Click(sender As System.Object, e As System.EventArgs) Handles btnGuardar.Click
         ' Index 0 is the entry selected by default when the list is filled, so it counts as no
-        ' justification chosen.
-        If ckbExcluirDaSeriacao.Checked AndAlso cmbMotivoDaExclusao.SelectedIndex = 0 Then
+        ' justification chosen; a deferral hides the combo and keeps its stored justification.
+        If ckbExcluirDaSeriacao.Checked AndAlso cmbMotivoDaExclusao.Visible AndAlso cmbMotivoDaExclusao.SelectedIndex = 0 Then
             MyMsg.W("Tem de selecionar uma justificação para excluir a candidatura." & vbNewLine & "Candidaturas excluídas não serão colocadas pela central.")
         Else
             EnviaDados(True)
@@ -155,9 +155,10 @@ Public Class JExclusaoDaSeriacao
             RaiseEvent AtualizaCandidatura(cand)
         Else
             MyMsg.W("Não foi possível comunicar com a central do município")
-            ' The box is reset without re-entering EnviaEstado, so the reset sends nothing.
+            ' The box goes back to the central's state without re-entering EnviaEstado, so the
+            ' reset sends nothing.
             RemoveHandler ckbValidada.CheckedChanged, AddressOf ckbValidada_CheckedChanged
-            ckbValidada.Checked = False
+            ckbValidada.Checked = Not ckbValidada.Checked
             AddHandler ckbValidada.CheckedChanged, AddressOf ckbValidada_CheckedChanged
         End If
     End Sub

@@ -221,7 +221,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
         RemoveHandler ckbCEI.CheckedChanged, AddressOf ckbCEI_CheckedChanged
         ckbCEI.Checked = candidatura.NeeCei
         AddHandler ckbCEI.CheckedChanged, AddressOf ckbCEI_CheckedChanged
-        lblRTP.Visible = CKBReduzTurma.Checked
+        lblRTP.Visible = CKBReduzTurma.Checked OrElse ckbCEI.Checked
         CKBPaisMenoresEEstudantes.Checked = candidatura.PaisEstudantesMenores
         ckbEncarregadoDelegadoNaoResidente.Checked = candidatura.EncarregadoDelegadoNaoResidente
         ckbTardia.Checked = candidatura.CandidaturaTardia

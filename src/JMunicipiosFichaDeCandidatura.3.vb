@@ -81,7 +81,8 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 	End Sub
 
 	Private Sub dgEscolas_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgEscolas.CellClick
-		' Each row's Tag holds its CandidaturaLinha. Rows without one ignore clicks.
+		' Each row's Tag holds its CandidaturaLinha. Rows without one, and the header row, ignore clicks.
+		If e.RowIndex < 0 Then Exit Sub
 		Dim linha As CandidaturaLinha = dgEscolas.Rows(e.RowIndex).Tag
 
 		If linha Is Nothing Then
@@ -300,14 +301,14 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 		cabecalho.EscalaoAbonoFamilia = candidatura.EscalaoAbonoFamilia
 		cabecalho.Processo = candidatura.Processo
 
-		' An attachment is uploaded only if a file was picked in this form. Attachment upload or
-		' delete happens before the header is sent, so a failed header send still leaves that
-		' change applied.
-		If CKBReduzTurma.Checked AndAlso Not String.IsNullOrEmpty(nomeFicheiroRTP) Then
+		' An attachment is uploaded only if a file was picked in this form; the class-reduction and
+		' the CEI proof share the application's one attachment. Attachment upload or delete happens
+		' before the header is sent, so a failed header send still leaves that change applied.
+		If (CKBReduzTurma.Checked OrElse ckbCEI.Checked) AndAlso Not String.IsNullOrEmpty(nomeFicheiroRTP) Then
 			CentralCandidaturasService.EnviaAnexoRTP(candidatura.Id, ficheiroRTP, nomeFicheiroRTP, "/api/candidaturas/SaveRTP")
 		End If
 
-		If Not CKBReduzTurma.Checked Then
+		If Not CKBReduzTurma.Checked AndAlso Not ckbCEI.Checked Then
 			CentralCandidaturasService.DeleteAnexoRTP("/api/candidaturas/DeleteRTP/{0}".FormatWith(candidatura.Id))
 		End If
 		Dim response = CentralCandidaturasService.EnviaCandidaturas(Of DadosDoCabecalho)(candidatura.CodigoMunicipio, candidatura.AnoLetivo, candidatura.CodigoAgrupamentoMISIEnvio, cabecalho, "/api/candidaturas/AtualizaDadosCandidatura", "")
@@ -351,10 +352,10 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 			RaiseEvent AtualizaCandidatura(candidatura)
 		Else
 			MyMsg.W("Não foi possível comunicar com a central do município")
-			' The checkbox is reset with its handler detached, so the reset does not call
-			' EnviaEstado again.
+			' The checkbox goes back to the central's state with its handler detached, so the
+			' reset does not call EnviaEstado again.
 			RemoveHandler ckbValidada.CheckedChanged, AddressOf ckbValidada_CheckedChanged
-			ckbValidada.Checked = False
+			ckbValidada.Checked = Not ckbValidada.Checked
 			AddHandler ckbValidada.CheckedChanged, AddressOf ckbValidada_CheckedChanged
 		End If
 	End Sub

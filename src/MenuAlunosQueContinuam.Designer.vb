@@ -51,7 +51,7 @@ Partial Class MenuAlunosQueContinuam
         Me.DG.Name = "DG"
         Me.DG.ReadOnly = True
         Me.DG.RowTemplate.DefaultCellStyle.FormatProvider = New System.Globalization.CultureInfo("pt-PT")
-        Me.DG.SelectionMode = Gizmox.WebGUI.Forms.DataGridViewSelectionMode.FullColumnSelect
+        Me.DG.SelectionMode = Gizmox.WebGUI.Forms.DataGridViewSelectionMode.FullRowSelect
         Me.DG.Size = New System.Drawing.Size(982, 306)
         Me.DG.TabIndex = 1
         Me.DG.UseInternalPaging = False

@@ -89,8 +89,9 @@ Public Class MenuAlunosQueContinuam
     Private Sub PreencheGrelha()
         DG.Clear()
         ' Filters remove rows from this copy only, so lCandidaturas keeps every loaded application
-        ' and a later filter change can bring rows back.
-        Dim listToDG As List(Of DGRowObject) = lCandidaturas.DeepClone()
+        ' and a later filter change can bring rows back. The rows are the loaded objects
+        ' themselves, so changes made through a row's Tag stay.
+        Dim listToDG As List(Of DGRowObject) = lCandidaturas.ToList()
 
         Dim listaPalavras As List(Of String)
         If Not String.IsNullOrEmpty(filtroTexto) Then
@@ -204,7 +205,7 @@ Public Class MenuAlunosQueContinuam
         If lblAviso.Text = "Importação não realizada" Then
             Exit Sub
         End If
-        If e.ColumnIndex = dgtEditar.Index Then
+        If e.ColumnIndex = dgtEditar.Index AndAlso e.RowIndex >= 0 Then
             Dim candidatura As DGRowObject = CType(DG.Rows(e.RowIndex).Tag, DGRowObject)
 
             Dim menu As New JExclusaoDaSeriacao()

@@ -101,9 +101,9 @@ Public Class MunicipiosCentralMatriculas
     End Sub
 
     Private Sub GetOfertas()
-        ' With nothing loaded the callback is not invoked, so the caller's offer list keeps its
-        ' previous contents.
-        If Not lCandidaturas.Any() Then Return
+        ' Before any year is loaded the callback is not invoked; a year with no applications
+        ' hands on an empty offer list.
+        If lCandidaturas Is Nothing Then Return
         Dim listaOfertas As List(Of Municipio.EscolaECursoParaCombo) = New List(Of Municipio.EscolaECursoParaCombo)
         Dim ofertas = lCandidaturas.Select(Function(l) New _
                                                       With {Key .NomeEscola = EscolaDaOferta(l), Key .NomeCurso = l.NomeCurso}).Distinct()
@@ -125,7 +125,7 @@ Public Class MunicipiosCentralMatriculas
 
     Private Sub dgMatriculas_CellClick(sender As Object, e As Gizmox.WebGUI.Forms.DataGridViewCellEventArgs) _
         Handles dgMatriCulas.CellClick
-        If e.ColumnIndex = dgtEditar.Index Then
+        If e.ColumnIndex = dgtEditar.Index AndAlso e.RowIndex >= 0 Then
             rowIndexEdicao = e.RowIndex
             ' Narrows every loaded application to its lines in this cluster that flag siblings,
             ' then drops applications left with none; this list is only used by the siblings form.
@@ -197,7 +197,7 @@ Public Class MunicipiosCentralMatriculas
 
     Private Sub ApagarCandidatura(_candidatura As CandidaturaCab)
         Dim anos As Integer() = _candidatura.LinhasCandidatura.Select(Function(x) x.AnoCurricular).ToArray()
-        lCandidaturas.RemoveAll(Function(c) c.OriginalObject.NumeroDeIdentificacao = _candidatura.NumeroDeIdentificacao AndAlso c.OriginalObject.LinhasCandidatura.Select(Function(x) x.AnoCurricular.IsIn(anos)).Any())
+        lCandidaturas.RemoveAll(Function(c) c.OriginalObject.NumeroDeIdentificacao = _candidatura.NumeroDeIdentificacao AndAlso c.OriginalObject.LinhasCandidatura.Any(Function(x) x.AnoCurricular.IsIn(anos)))
         PreencheGrelha()
     End Sub
 
@@ -205,18 +205,17 @@ Public Class MunicipiosCentralMatriculas
         Dim anos As Integer() = _candidatura.LinhasCandidatura.Select(Function(x) x.AnoCurricular).ToArray()
         ' Removes the previous entries with the same identification number before the edited
         ' application is added again.
-        lCandidaturas.RemoveAll(Function(c) c.OriginalObject.NumeroDeIdentificacao = _candidatura.NumeroDeIdentificacao AndAlso c.OriginalObject.LinhasCandidatura.Select(Function(x) x.AnoCurricular.IsIn(anos)).Any())
+        lCandidaturas.RemoveAll(Function(c) c.OriginalObject.NumeroDeIdentificacao = _candidatura.NumeroDeIdentificacao AndAlso c.OriginalObject.LinhasCandidatura.Any(Function(x) x.AnoCurricular.IsIn(anos)))
 
-        ' First throws if the application has no first-preference line with a school;
-        ' PreencheGrelhaAno loads only applications that have one.
-        Dim linha As CandidaturaLinha = _candidatura.LinhasCandidatura.First(Function(l) l.OrdemPreferencia = 1 AndAlso l.CodigoEscola > 0)
+        ' The row shows the application's first line in this cluster, as PreencheGrelhaAno does.
+        Dim linha As CandidaturaLinha = _candidatura.LinhasCandidatura.First(Function(l) l.CodigoAgrupamento = GetCodAgrupamento())
 
         Dim nObject As DGRowObject
         Dim possuiEscolaDeAgrupamento As Boolean
 
         nObject = New DGRowObject With {
                 .NomeAluno = _candidatura.NomeAluno, .Processo = _candidatura.Processo,
-                .NumeroIdentificacao = _candidatura.NumeroDeIdentificacao, .NomeEscola = linha.NomeEscola,
+                .NumeroIdentificacao = _candidatura.NumeroDeIdentificacao, .NomeEscola = linha.OrdemPreferencia & "ª Opção - " & linha.NomeEscola.ReduzNomeEscolaMunicipio(SharedFunctions.GetNomeMunicipio()),
                 .NomeCurso = linha.NomeCurso, .AnoDescricao = linha.AnoDescricao, .Disciplinas = linha.Disciplinas(),
                 .ImportadaDoPortal = _candidatura.ImportadaDoPortal, .OriginalObject = _candidatura
             }

@@ -41,7 +41,8 @@ Public Class PesquisaIrmaosService
         ' Guardian data comes through a left join, so students without one are still returned with
         ' an empty NomeEE.
         Dim query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, FK_Ano, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar from M_Matricula join M_Turma on fk_turma = PK_Turma join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on FK_EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoDaMatricula in (1, 8, 6) and M_Turma.FK_Escola = {idEscola} and ({{0}}) "
-        Dim likeApelidoAluno As String = ""
+        ' With no student surname the first pass (here and in the vocational query) matches no one.
+        Dim likeApelidoAluno As String = "1 = 0"
         Dim likeNomeEE As String = ""
 
         If apelido.Any() Then
@@ -181,7 +182,7 @@ Public Class PesquisaIrmaosService
 
         If SubSistema.TemProfissional(False) Then
             ' Unlike the regular query, only enrolment situation 1 is accepted here.
-            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, FK_Ano, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1 and M_Turma.FK_EscolaAgrupamento in ({String.Join(", ", idEscola)})  and numeroprocesso = {processo}"
+            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, FK_Ano, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1 and M_Turma.FK_EscolaAgrupamento in ({String.Join(", ", idEscola)})  and numeroprocesso = {processo}"
             res.Merge(SQL.Q(BdItem.Profissional, query))
         End If
         'Vamos agora validar quem existe naquela escola
@@ -220,7 +221,7 @@ Public Class PesquisaIrmaosService
         res = SQL.Q(BdItem.Basico, query)
 
         If SubSistema.TemProfissional(False) Then
-            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar   from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1  and pk_identaluno = {fkAluno}"
+            query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar   from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula = 1  and pk_identaluno = {fkAluno}"
             res.Merge(SQL.Q(BdItem.Profissional, query))
         End If
         'Vamos agora validar quem existe naquela escola

@@ -529,9 +529,9 @@ Public Module UiExtensions
         ' The CR LF pair is replaced before a lone CR or LF is handled, so the pair is not
         ' converted twice. The inserted text holds the word chr, not control characters, so the
         ' later Replace calls leave it alone.
-        ret = Replace(ret, Chr(13) & Chr(10), "' + chr(10) + chr(13) + '") 'CarriageReturn (La \r de php)
-        ret = Replace(ret, Chr(13), "' + chr(10) + '")    'CarriageReturn (La \r de php)
-        ret = Replace(ret, Chr(10), "' + chr(13) + '")    'LineFeed (La \n de php)
+        ret = Replace(ret, Chr(13) & Chr(10), "' + chr(13) + chr(10) + '") 'CarriageReturn (La \r de php)
+        ret = Replace(ret, Chr(13), "' + chr(13) + '")    'CarriageReturn (La \r de php)
+        ret = Replace(ret, Chr(10), "' + chr(10) + '")    'LineFeed (La \n de php)
         Return If(ComPlicas, Chr(39) & ret & Chr(39), ret)
 
     End Function
@@ -573,7 +573,7 @@ Public Module UiExtensions
     <Extension()> _
     Public Sub SetPage(ByRef dg As DataGridView, ByVal line As Integer)
         If dg.UseInternalPaging = False Then Exit Sub
-        dg.CurrentPage = Math.Round((line / dg.ItemsPerPage) + 1, 0, MidpointRounding.AwayFromZero)
+        dg.CurrentPage = (line \ dg.ItemsPerPage) + 1
         dg.Update()
     End Sub
 
@@ -621,7 +621,7 @@ Public Module UiExtensions
         ' With canRepeatEvent, the value is compared against a placeholder instead of the stored
         ' value, so the event is not skipped.
         If tag Is Nothing OrElse canRepeatEvent Then tag = "-100"
-        Dim result As Boolean = combo.SelectedValue Is tag
+        Dim result As Boolean = Object.Equals(combo.SelectedValue, tag)
         combo.Tag = combo.SelectedValue
         Return result
     End Function
@@ -781,9 +781,9 @@ Public Module UiExtensions
 
         Dim filter As String = "{0} = {1}"
         Dim SelectedValue As Object = row.Cells(cmb.Index).Value
-        ' String key columns need quotes in the Select filter, while numeric keys must stay
-        ' unquoted.
-        If source.Columns(cmb.ValueMember).DataType Is GetType(String) Then filter = "{0} = '{1}'"
+        ' String key columns need quotes in the Select filter, with the value's own quotes doubled,
+        ' while numeric keys must stay unquoted.
+        If source.Columns(cmb.ValueMember).DataType Is GetType(String) Then filter = "{0} = '{1}'" : SelectedValue = Convert.ToString(SelectedValue).Replace("'", "''")
         Dim rows As Data.DataRow() = source.Select(filter.FormatWith(cmb.ValueMember, SelectedValue))
 
         If rows.Length = 0 Then Return ifnot
@@ -839,6 +839,7 @@ Public Module UiExtensions
         For Each r As DataGridViewRow In dgv.Rows
             Dim row As New List(Of Object)
             For Each c As DataGridViewCell In r.Cells
+                If hiddenColumnsToo = False AndAlso dgv.Columns(c.ColumnIndex).Visible = False Then Continue For
                 row.Add(c.Value)
             Next
             dt.Rows.Add(row.ToArray)
@@ -1435,10 +1436,10 @@ Public Module UiExtensions
             ' 3. The last chunk is always taken whole and is never cut at a sentence stop.
             If aux_lastStop < index + charsCountLimitForEachItem AndAlso list.Count + 1 < counter Then
                 list.Add(TryMid(text, lastStop + 1, aux_lastStop))
-                lastStop = aux_lastStop
+                lastStop += aux_lastStop
             Else
                 list.Add(aux)
-                lastStop = index + charsCountLimitForEachItem
+                lastStop += charsCountLimitForEachItem
             End If
         Next
         Return list
@@ -1589,8 +1590,8 @@ Public Module UiExtensions
         If nomeEscola.StartsWith("Jardim de infância") Then nomeEscola = nomeEscola.Replace("Jardim de infância", "JI")
         If nomeEscola.StartsWith("Jardim de Infância") Then nomeEscola = nomeEscola.Replace("Jardim de Infância", "JI")
 
-        If nomeEscola.StartsWith("Escola Básica") Then nomeEscola = nomeEscola.Replace("Escola Básica", "EB")
         If nomeEscola.StartsWith("Escola Básica Integrada") Then nomeEscola = nomeEscola.Replace("Escola Básica Integrada", "EBI")
+        If nomeEscola.StartsWith("Escola Básica") Then nomeEscola = nomeEscola.Replace("Escola Básica", "EB")
         If nomeEscola.StartsWith("Escola Secundária") Then nomeEscola = nomeEscola.Replace("Escola Secundária", "ES")
 
         'if is another municipality then we should display shor name for existing schools in other municipalities

@@ -76,6 +76,16 @@ Public Class CandidaturasControllerTests
     End Sub
 
     <Fact>
+    Public Sub AreaDoTrabalhoVaiParaOAnoPedido()
+        ' The school's line of another year comes first; the area is set for the year asked for.
+        Envia(Candidatura("CC 20000003", "Trabalho", Linha(Agrupamento, 1001, 11), Linha(Agrupamento, 1001, 14, 2)))
+        Dim cand = DaCentral("CC 20000003", 14)
+        Dim controller As New CandidaturasController
+        Assert.True(controller.SetAreaInfluenciaTrabalhoEE(1001, 14, cand))
+        Assert.Equal(SITUACAOINFLUENCIA.INFLUENTE, controller.getCandidaturaByID(cand.Id).LinhasCandidatura.Single(Function(l) l.AnoCurricular = 14).SitInfluenciaMoradaTrabalhoEncEduc)
+    End Sub
+
+    <Fact>
     Public Sub DataDaUltimaImportacao()
         Dim controller As New CandidaturasController
 

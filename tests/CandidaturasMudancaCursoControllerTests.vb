@@ -35,7 +35,7 @@ Public Class CandidaturasMudancaCursoControllerTests
         Assert.Equal({"123456789", "Tiago Curso", "1000-000", "Lisboa", "Rosa Curso", "1100-000", "Rua D 4"},
                      {candidatura.NumeroDeIdentificacao, candidatura.NomeAluno, candidatura.CodigoPostalAluno, candidatura.LocalidadeAluno,
                       candidatura.NomeEncEduc, candidatura.CodigoPostalResidenciaEncEduc, candidatura.MoaradaResidenciaEncEduc})
-        Assert.Equal({1100, AnoLetivoCentral, 5101, Agrupamento}, {candidatura.Processo, candidatura.AnoLetivo, candidatura.CodigoEscolaAnoAnterior, candidatura.CodigoAgrupamentoAnoAnterior})
+        Assert.Equal({1100, AnoLetivoCentral, 5101, Agrupamento, Municipio}, {candidatura.Processo, candidatura.AnoLetivo, candidatura.CodigoEscolaAnoAnterior, candidatura.CodigoAgrupamentoAnoAnterior, candidatura.CodigoMunicipio})
 
         Dim mesmoCurso = controller.AtribuirCursoEEnviar(301, "Ciências e Tecnologias", New List(Of String), 5101)
         Assert.False(mesmoCurso.Sucesso)

@@ -25,11 +25,11 @@ Public Class GeradorCandidaturasControllerTests
     ''' Ana chooses a public school by code, one by name only and a private school; Rui's guardian
     ''' is his grandmother, who lives elsewhere; Teo applies for the 10th year only.
     ''' </summary>
-    Private Shared Function Folha(estadoDaAna As String) As String
+    Private Shared Function Folha(estadoDaAna As String, Optional colegioDaAna As String = "8888") As String
         Return EscreveFolha({
                 colunas,
                 New String() {"P-1", estadoDaAna, "Não", "Pai", "João Rio", "Rua A 1", "Ana Rio", "Cartão de Cidadão", "12345678", "2015-03-02", "Rua A 1",
-                 "5201", "Escola Básica do Rio", "Básico", "5", "7777", "escola basica do monte", "Básico", "5", "8888", "Colégio da Ponte", "Básico", "5", "", "", "", ""},
+                 "5201", "Escola Básica do Rio", "Básico", "5", "7777", "escola basica do monte", "Básico", "5", colegioDaAna, "Colégio da Ponte", "Básico", "5", "", "", "", ""},
                 New String() {"P-2", "Ativa", "Não", "Avó", "Maria Longe", "Avenida do Norte 99, Porto", "Rui Longe", "Passaporte", "X1", "2015-06-07", "Rua B 2",
                  "5201", "Escola Básica do Rio", "Básico", "5", "", "", "", "", "", "", "", "", "", "", "", ""},
                 New String() {"P-3", "Ativa", "Não", "Mãe", "Lia Alto", "Rua E 5", "Teo Alto", "Cartão de Cidadão", "87654321", "2009-01-02", "Rua E 5",
@@ -71,9 +71,21 @@ Public Class GeradorCandidaturasControllerTests
         ' The same sheet again brings nothing new.
         Assert.Equal("Não existem candidaturas a enviar.", Importa(Folha("Ativa")))
 
+        ' Ana drops her third choice: her application goes again.
+        Assert.Equal("Candidaturas enviadas com sucesso : 1", Importa(Folha("Ativa", "")))
+
         ' A row marked deleted takes its application out of the central.
         Importa(Folha("Eliminado"))
         Assert.DoesNotContain(New CandidaturasController().getCandidaturas(9), Function(c) c.NumeroDeIdentificacao = "CC 12345678")
+    End Sub
+
+    <Fact>
+    Public Sub EscolaPrivadaAnteriorDeCodigoNaoNumerico()
+        Insere("EscolasPrivado_MISI", "Codigo", "CP-9", "Designacao", "Colégio do Largo")
+        Dim folha = EscreveFolha({colunas.Concat({"Nome Escola Sit Anterior"}).ToArray(),
+                New String() {"P-4", "Ativa", "Não", "Mãe", "Sara Largo", "Rua F 6", "Leo Largo", "Cartão de Cidadão", "11223344", "2015-04-05", "Rua F 6",
+                 "5201", "Escola Básica do Rio", "Básico", "5", "", "", "", "", "", "", "", "", "", "", "", "", "Colégio do Largo"}})
+        Assert.Equal("Candidaturas enviadas com sucesso : 1", Importa(folha))
     End Sub
 
 End Class

@@ -125,6 +125,22 @@ Public Class JMunicipiosFichaDeCandidaturaTests
     End Sub
 
     <Fact>
+    Public Sub DocumentoDoCEISobeAoGuardarEMostraALigacao()
+        Dim cab = NaCentral(Candidatura("CC 30000008", "Cris CEI", LinhaDe(Agrupamento, 1001, 1)))
+        Dim ficheiro = IO.Path.Combine(IO.Path.GetTempPath(), "cei-teste.pdf")
+        IO.File.WriteAllBytes(ficheiro, {5, 6})
+        Using form = Abre(cab)
+            NoDialogo(Of Form)(Sub() form.ckbCEI.Checked = True, Sub(dialogo) EscolheFicheiro(dialogo, ficheiro))
+            Assert.False(form.CKBReduzTurma.Checked)
+            form.btnGuardar.PerformClick()
+        End Using
+        Assert.Equal({5, 6}, CentralCandidaturasService.GetFile("/api/candidaturas/GetRTP/" & cab.Id).Item2)
+        Using form = Abre(New CandidaturasController().getCandidaturaByID(cab.Id))
+            Assert.True(form.lblRTP.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EditarUmaLinhaSubstituiANaGrelhaENaCentral()
         Dim cab = NaCentral(Candidatura("CC 30000005", "Lia Linha", LinhaDe(Agrupamento, 1001, 1), LinhaDe(Outro, 1002, 2)))
         Using form = Abre(cab)

@@ -24,6 +24,7 @@ Public Class MenuAlunosQueContinuamTests
         validada.Validada = True
         Dim excluida = Candidatura("790000002", "Bia", Linha(Agrupamento, 2001, 9))
         excluida.ExcluidaDaSeriacao = True
+        excluida.JustificacaoDaExclusao = CandidaturasController.GetTextoAdiamento()
         Dim continuacao = Candidatura("790000003", "Caio", Linha(Agrupamento, 2001, 9))
         continuacao.CodigoEscolaAnoAnterior = 1999
         Dim portal = Candidatura("790000003", "Caio", Linha(Agrupamento, 2002, 9))
@@ -68,6 +69,9 @@ Public Class MenuAlunosQueContinuamTests
         Assert.Equal(Color.Empty, Fila("Caio").DefaultCellStyle.BackColor)
         Assert.True(CBool(Fila("Caio", True).Cells(ctrl.dgtPortal.Index).Value))
         Assert.IsAssignableFrom(Of Image)(Fila("Ana").Cells(ctrl.dgtEditar.Index).FormattedValue)
+        ' A click on the edit column's header (row -1), as Visual WebGUI raises it, opens nothing.
+        Dim cellClick = CType(GetType(Gizmox.WebGUI.Forms.DataGridView).GetField("CellClickEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ctrl.DG), [Delegate])
+        cellClick.DynamicInvoke(ctrl.DG, New Gizmox.WebGUI.Forms.DataGridViewCellEventArgs(ctrl.dgtEditar.Index, -1))
     End Sub
 
     <Fact>
@@ -93,6 +97,24 @@ Public Class MenuAlunosQueContinuamTests
         Assert.Equal(3, c.EscalaoAbonoFamilia)
         Assert.Equal(Color.LightPink, Fila("Caio").DefaultCellStyle.BackColor)
         Assert.Contains("Candidatura atualizada com sucesso.", Mensagens())
+        ' A search fills the grid again: the exclusion stays.
+        ctrl.btnFiltro_Click("CAIO")
+        Assert.Equal(Color.LightPink, Fila("Caio").DefaultCellStyle.BackColor)
+    End Sub
+
+    <Fact>
+    Public Sub AdiamentoExcluidoGuardaSemPedirJustificacao()
+        Dim id = Original("Bia").Id
+        NoDialogo(Of JExclusaoDaSeriacao)(Sub() Edita("Bia"),
+            Sub(d)
+                Assert.False(d.cmbMotivoDaExclusao.Visible)
+                d.ckbCEI.Checked = True
+                d.btnGuardar.PerformClick()
+            End Sub)
+        Assert.Contains("Candidatura atualizada com sucesso.", Mensagens())
+        Dim c = NaCentral(id)
+        Assert.True(c.ExcluidaDaSeriacao AndAlso c.NeeCei)
+        Assert.Equal(CandidaturasController.GetTextoAdiamento(), c.JustificacaoDaExclusao)
     End Sub
 
     <Fact>

@@ -62,6 +62,9 @@ Public Class MunicipiosCentralMatriculasTests
         Assert.Equal({"P-172360", "1ª Opção - EB do Monte", "Básico"}, {Fila("Ana Luz").Cells(ctrl.dgtPortal.Index).Value, Fila("Ana Luz").Cells(ctrl.dgtEscola.Index).Value, Fila("Ana Luz").Cells(ctrl.dgtCurso.Index).Value})
         Assert.Equal("2ª Opção - EB do Vale", Fila("Caio Manual").Cells(ctrl.dgtEscola.Index).Value)
         Assert.Equal({Color.MediumAquamarine, Color.LightPink, Color.Yellow}, ctrl.dgMatriculas.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.DefaultCellStyle.BackColor))
+        ' A click selects the pupil's whole row.
+        ctrl.dgMatriculas.CurrentCell = Fila("Bia Araujo Ribeiro").Cells(ctrl.dgtNome.Index)
+        Assert.Equal(Fila("Bia Araujo Ribeiro").Index, Assert.Single(ctrl.dgMatriculas.SelectedRows.Cast(Of DataGridViewRow)).Index)
 
         Dim esperados = {({"Bia Araujo Ribeiro", "Caio Manual"}), ({"Bia Araujo Ribeiro"}), ({"Bia Araujo Ribeiro"}), ({"Ana Luz"})}
         For filtro = 1 To 4
@@ -112,7 +115,13 @@ Public Class MunicipiosCentralMatriculasTests
     <Fact>
     Public Sub OEditarAbreAFichaDaCandidatura()
         NoDialogo(Of JMunicipiosFichaDeCandidatura)(Sub() Clica(ctrl.dgMatriculas, ctrl.dgtEditar.Index, Fila("Caio Manual").Index),
-            Sub(frm) Assert.Equal({"Caio Manual", "172360003"}, {frm.txtNomeAluno.Text, frm.txtDocIndAluno.Text}))
+            Sub(frm)
+                Assert.Equal({"Caio Manual", "172360003"}, {frm.txtNomeAluno.Text, frm.txtDocIndAluno.Text})
+                frm.btnGuardar.PerformClick()
+            End Sub)
+        ' Saved and filled again, the row still shows the group's line of the application.
+        ctrl.FiltraOferta("Escola Básica do Vale", "Ensino Básico")
+        Assert.Equal("2ª Opção - EB do Vale", Fila("Caio Manual").Cells(ctrl.dgtEscola.Index).Value)
     End Sub
 
 End Class

@@ -34,6 +34,9 @@ Public Class PesquisaIrmaosServiceTests
         ' Through the guardian's surname too: both of her pupils, each once.
         Dim porEE = PesquisaIrmaosService.SearchForStudent(2024, Escola, {"Lima"}.ToList(), {"goncalves"}.ToList())
         Assert.Equal({501, 502}, porEE.Select(Function(x) x.Processo).OrderBy(Function(x) x))
+        ' Only the guardian's surname, none of the pupil's.
+        Dim soEE = PesquisaIrmaosService.SearchForStudent(2024, Escola, New List(Of String), {"goncalves"}.ToList())
+        Assert.Equal({501, 502}, soEE.Select(Function(x) x.Processo).OrderBy(Function(x) x))
     End Sub
 
     <Fact>

@@ -153,9 +153,9 @@ CREATE TABLE Escolas_MISI (
     Freguesia VARCHAR(6)
 );
 
--- The private schools.
+-- The private schools; their codes are text, not always numbers.
 CREATE TABLE EscolasPrivado_MISI (
-    Codigo INT PRIMARY KEY,
+    Codigo VARCHAR(20) PRIMARY KEY,
     Designacao VARCHAR(255)
 );
 

@@ -18,25 +18,7 @@ Namespace Gizmox.WebGUI.Forms
             RowTemplate = New DataGridViewRow()
             ' Visual WebGUI's grid holds no row for new entries in Rows: the last row is the last added.
             AllowUserToAddRows = False
-            modoDeSelecao = CType(MyBase.SelectionMode, DataGridViewSelectionMode)
         End Sub
-
-        Private modoDeSelecao As DataGridViewSelectionMode
-
-        ''' <summary>
-        ''' Visual WebGUI takes full-column selection beside columns that sort by their header, which
-        ''' Windows Forms refuses (InvalidOperationException); the mode is kept as set, and the
-        ''' desktop grid then selects cells, so its headers still sort.
-        ''' </summary>
-        Public Shadows Property SelectionMode As DataGridViewSelectionMode
-            Get
-                Return modoDeSelecao
-            End Get
-            Set(value As DataGridViewSelectionMode)
-                modoDeSelecao = value
-                MyBase.SelectionMode = If(value = DataGridViewSelectionMode.FullColumnSelect, DataGridViewSelectionMode.CellSelect, value)
-            End Set
-        End Property
 
         Public Overloads Sub Update(redraw As Boolean)
             Update()
@@ -143,8 +125,7 @@ Namespace Gizmox.WebGUI.Forms
     End Enum
 
     Public Enum DataGridViewSelectionMode
-        CellSelect = 0
-        FullColumnSelect = 2
+        FullRowSelect = 1
     End Enum
 
     Public Enum DataGridViewColumnSortMode
