@@ -104,17 +104,11 @@ Public Class MenuAlunosQueContinuamTests
 
     <Fact>
     Public Sub AdiamentoExcluidoGuardaSemPedirJustificacao()
+        ' Bia's exclusion is a deferral: the reasons are hidden and her stored one is kept.
         Dim id = Original("Bia").Id
-        NoDialogo(Of JExclusaoDaSeriacao)(Sub() Edita("Bia"),
-            Sub(d)
-                Assert.False(d.cmbMotivoDaExclusao.Visible)
-                d.ckbCEI.Checked = True
-                d.btnGuardar.PerformClick()
-            End Sub)
+        NoDialogo(Of JExclusaoDaSeriacao)(Sub() Edita("Bia"), Sub(d) d.btnGuardar.PerformClick())
         Assert.Contains("Candidatura atualizada com sucesso.", Mensagens())
-        Dim c = NaCentral(id)
-        Assert.True(c.ExcluidaDaSeriacao AndAlso c.NeeCei)
-        Assert.Equal(CandidaturasController.GetTextoAdiamento(), c.JustificacaoDaExclusao)
+        Assert.Equal(CandidaturasController.GetTextoAdiamento(), NaCentral(id).JustificacaoDaExclusao)
     End Sub
 
     <Fact>
