@@ -323,11 +323,9 @@ Public Class CandidaturasController
         For Each componente In candidatura.LinhasCandidatura.Where(Function(x) x.CodigoEscola = codigoEscola)
             componente.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.INFLUENTE
         Next
-        ' The year is idAno, as in the other area methods, whatever years the school's lines have.
-        Dim anoCurricular = idAno
-        Dim nivel = ConverteAnosEmNivel(anoCurricular)
+        Dim nivel = ConverteAnosEmNivel(idAno)
         Dim strURL = "/api/areasinfluencia/SetAreaInfluenciaTrabalhoEE"
-        If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, anoCurricular, nivel) Then
+        If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno, nivel) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
                                                           x.SitInfluenciaMoradaTrabalhoEncEduc = 1

@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 12's core: the group's pupils who apply to another group.
+' The group's pupils who apply to another group.
 Public Class AlunosQueSaemControllerTests
 
     Private Const Agrupamento As Integer = 172252

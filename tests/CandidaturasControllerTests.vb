@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Job 2's core: the group's applications of a curricular year, completed and checked against the
+' The group's applications of a curricular year, completed and checked against the
 ' group's own records; and the controller's requests to the central.
 Public Class CandidaturasControllerTests
 

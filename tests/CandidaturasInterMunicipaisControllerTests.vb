@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Job 17's core: the applications that cross the municipality's border next to this group.
+' The applications that cross the municipality's border next to this group.
 Public Class CandidaturasInterMunicipaisControllerTests
 
     Private Const Municipio As Integer = 1106

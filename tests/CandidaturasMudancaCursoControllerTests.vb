@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 23's core: a secondary pupil's application for another course.
+' A secondary pupil's application for another course.
 Public Class CandidaturasMudancaCursoControllerTests
 
     Private Const Agrupamento As Integer = 172254

@@ -30,7 +30,7 @@ Public Module Central
         Return New CandidaturaLinha With {.CodigoAgrupamento = agrupamento, .CodigoEscola = escola, .AnoCurricular = anoCurricular, .OrdemPreferencia = ordem, .CodigoMunicipio = Municipio}
     End Function
 
-    ''' <summary>A line of the 5th year (code 5) for the course 7, "Ensino Básico".</summary>
+    ''' <summary>A line of the 1st year (code 5) for the course 7, "Ensino Básico".</summary>
     Public Function LinhaDe(agrupamento As Integer, escola As Integer, ordem As Integer) As CandidaturaLinha
         Dim l = Linha(agrupamento, escola, 5, ordem)
         l.CodigoCurso = 7

@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports ClosedXML.Excel
 
-' Job 13's core: the portal's spreadsheet of applications, read and sent to the central.
+' The portal's spreadsheet of applications, read and sent to the central.
 Public Class GeradorCandidaturasControllerTests
 
     Private Const Agrupamento As Integer = 172255

@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 20: a manual application, written in its dialog and sent to the central.
+' A manual application, written in its dialog and sent to the central.
 Public Class JAddCandidaturaTests
 
     Private Const Agrupamento As Integer = 172313

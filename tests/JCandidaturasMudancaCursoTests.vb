@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 23: a secondary pupil's course-change application, made in the form the candidates tab opens.
+' A secondary pupil's course-change application, made in the form the candidates tab opens.
 Public Class JCandidaturasMudancaCursoTests
 
     Private Const Agrupamento As Integer = 172254

@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 18's display: the comparator grid built from the csv its caller hands over.
+' The comparator grid built from the csv its caller hands over.
 Public Class JComparadorCandidaturasTests
 
     Private Function Abre(ParamArray linhas As String()) As JComparadorCandidaturas

@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 22: the placement lists the central published, listed and downloaded.
+' The placement lists the central published, listed and downloaded.
 Public Class JDocumentosTests
 
     Private Const Agrupamento As Integer = 172315

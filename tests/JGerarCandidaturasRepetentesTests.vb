@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 21: last year's applications of the group sent again for this year, but not for pupils who passed.
+' Last year's applications of the group sent again for this year, but not for pupils who passed.
 Public Class JGerarCandidaturasRepetentesTests
 
     Private Const Agrupamento As Integer = 172314

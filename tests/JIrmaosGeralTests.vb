@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 10: the siblings view that the candidates tab opens under the quick filter "irmãos".
+' The siblings view that the candidates tab opens under the quick filter "irmãos".
 Public Class JIrmaosGeralTests
 
     Private Const Agrupamento As Integer = 172254

@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Jobs 7, 8 and 9: a candidate's record, opened on an application from the central as the
+' A candidate's record, opened on an application from the central as the
 ' candidates' tab opens it; its lines' dialogs and the influence areas dialog.
 Public Class JMunicipiosFichaDeCandidaturaTests
     Implements IDisposable

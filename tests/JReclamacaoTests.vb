@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Job 14: the complaints about this group's lines, on a year's choice and from the menu.
+' The complaints about this group's lines, on a year's choice and from the menu.
 Public Class JReclamacaoTests
 
     Private Const Agrupamento As Integer = 172312

@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Job 18: an offer chosen among the central's offers opens the comparator with its applications.
+' An offer chosen among the central's offers opens the comparator with its applications.
 Public Class JSeleccaoDeCandidaturasComparacaoTests
 
     Private Const Agrupamento As Integer = 172300

@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Jobs 15 to 17: the lists MenuCM's options print from the year's applications, read back from the
+' The lists MenuCM's options print from the year's applications, read back from the
 ' downloads folder with pdftotext.
 Public Class ListagensTests
 

@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Jobs 11 and 19: the continuation tab, its validation dialog and merge with a portal application,
+' The continuation tab, its validation dialog and merge with a portal application,
 ' and the bulk school change.
 Public Class MenuAlunosQueContinuamTests
     Implements IDisposable

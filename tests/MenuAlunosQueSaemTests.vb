@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 12: the tab of the group's pupils who apply to another group.
+' The tab of the group's pupils who apply to another group.
 Public Class MenuAlunosQueSaemTests
 
     Private Const Agrupamento As Integer = 179902

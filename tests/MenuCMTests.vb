@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Jobs 1 to 4 through the program's window: Form1 starts MenuCM (group 172250, municipality 1105);
+' The program's window: Form1 starts MenuCM (group 172250, municipality 1105);
 ' the year's three tabs, the search across them and the offer filter.
 Public Class MenuCMTests
 

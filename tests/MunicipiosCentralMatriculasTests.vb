@@ -3,8 +3,8 @@ Imports ClosedXML.Excel
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Jobs 5, 6, 10 and the candidates of job 2: the candidates tab as MenuCM shows it, on the 5th
-' year of the group's portal and manual applications.
+' The candidates tab as MenuCM shows it, on the 1st year (code 5)
+' of the group's portal and manual applications.
 Public Class MunicipiosCentralMatriculasTests
     Implements IDisposable
 

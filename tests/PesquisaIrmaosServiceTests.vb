@@ -1,6 +1,6 @@
 Imports CentralMatriculas
 
-' Job 10's core: the pupils of a school who may be an applicant's siblings.
+' The pupils of a school who may be an applicant's siblings.
 Public Class PesquisaIrmaosServiceTests
 
     Private Const Escola As Integer = 345678

@@ -1,7 +1,7 @@
 Imports CentralMatriculas
 Imports InovarSisoDal.CentralCandidaturas
 
-' Job 13 through its form: the user picks the portal's spreadsheet and the applications go to the central.
+' The portal's spreadsheet import through its form: the user picks the portal's spreadsheet and the applications go to the central.
 Public Class frmImportarCandidaturasPortalEscolasTests
 
     Private Const Agrupamento As Integer = 172311
