@@ -308,10 +308,10 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno, nivel) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          ' Values written back by this group of methods: 1
-                                                          ' after setting an area, 2 after a complaint, 0
-                                                          ' after a removal.
-                                                          x.SitInfluenciaMoradaResidenciaEncEduc = 1
+                                                          ' Values written back by this group of methods: INFLUENTE
+                                                          ' after setting an area, RECLAMADA after a complaint,
+                                                          ' NAO after a removal.
+                                                          x.SitInfluenciaMoradaResidenciaEncEduc = SITUACAOINFLUENCIA.INFLUENTE
                                                       End If
                                                   End Sub)
             Return True
@@ -328,7 +328,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno, nivel) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaTrabalhoEncEduc = 1
+                                                          x.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.INFLUENTE
                                                       End If
                                                   End Sub)
             Return True
@@ -346,7 +346,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno, nivel) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaAluno = 1
+                                                          x.SitInfluenciaMoradaAluno = SITUACAOINFLUENCIA.INFLUENTE
                                                       End If
                                                   End Sub)
             Return True
@@ -360,7 +360,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaResidenciaEncEduc = 2
+                                                          x.SitInfluenciaMoradaResidenciaEncEduc = SITUACAOINFLUENCIA.RECLAMADA
                                                       End If
                                                   End Sub)
             Return True
@@ -374,7 +374,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaTrabalhoEncEduc = 2
+                                                          x.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.RECLAMADA
                                                       End If
                                                   End Sub)
             Return True
@@ -388,7 +388,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaAluno = 2
+                                                          x.SitInfluenciaMoradaAluno = SITUACAOINFLUENCIA.RECLAMADA
                                                       End If
                                                   End Sub)
             Return True
@@ -402,7 +402,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaAluno = 0
+                                                          x.SitInfluenciaMoradaAluno = SITUACAOINFLUENCIA.NAO
                                                       End If
                                                   End Sub)
             Return True
@@ -416,7 +416,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaResidenciaEncEduc = 0
+                                                          x.SitInfluenciaMoradaResidenciaEncEduc = SITUACAOINFLUENCIA.NAO
                                                       End If
                                                   End Sub)
             Return True
@@ -429,7 +429,7 @@ Public Class CandidaturasController
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
                                                       If x.CodigoEscola = codigoEscola Then
-                                                          x.SitInfluenciaMoradaTrabalhoEncEduc = 0
+                                                          x.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.NAO
                                                       End If
                                                   End Sub)
             Return True

@@ -93,9 +93,9 @@ Partial Public Class JMunicipiosFichaDeCandidatura
                                 ep.Disciplinas,
                                BoolToPT(ep.FrequentouIpssDaArea),
                                BoolToPT(ep.TemIrmaosNaEscola),
-                               BoolToPT(ep.SitInfluenciaMoradaResidenciaEncEduc = 1),
-                               BoolToPT(ep.SitInfluenciaMoradaTrabalhoEncEduc = 1),
-                               BoolToPT(ep.SitInfluenciaMoradaAluno = 1),
+                               BoolToPT(ep.SitInfluenciaMoradaResidenciaEncEduc = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
+                               BoolToPT(ep.SitInfluenciaMoradaTrabalhoEncEduc = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
+                               BoolToPT(ep.SitInfluenciaMoradaAluno = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
                                BoolToPT(ep.ColocadaPorForcaMaior))
 
             ' Only rows from the user's own agrupamento, or every row when that agrupamento is not
@@ -104,7 +104,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
             If ep.CodigoAgrupamento = (SharedFunctions.GetCodAgrupamento) OrElse
                Not SharedFunctions.ListaAgrupamentos.Contains(SharedFunctions.GetCodAgrupamento) Then
 
-                dgEscolas.LastRow.Cells(dgtImagem.Index).Value = MyResources.GetIcon(32)
+                dgEscolas.LastRow.Cells(dgtImagem.Index).Value = MyResources.GetIcon(MyResourcesIcons.Editar)
                 dgEscolas.LastRow.Tag = ep
 
             End If

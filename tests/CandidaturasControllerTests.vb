@@ -66,13 +66,13 @@ Public Class CandidaturasControllerTests
         Dim situacaoLocal = Function() cand.LinhasCandidatura.Single(Function(l) l.CodigoEscola = 1001).SitInfluenciaMoradaResidenciaEncEduc
 
         Assert.True(controller.SetAreaInfluenciaResidenciaEE(1001, 14, cand))
-        Assert.Equal({1, 1}, {CInt(situacaoLocal()), CInt(situacaoNaCentral())})
+        Assert.Equal({SITUACAOINFLUENCIA.INFLUENTE, SITUACAOINFLUENCIA.INFLUENTE}, {situacaoLocal(), situacaoNaCentral()})
         Assert.True(controller.ReclamaAreaInfluenciaResidenciaEE(1001, 14, cand))
-        Assert.Equal({2, 2}, {CInt(situacaoLocal()), CInt(situacaoNaCentral())})
+        Assert.Equal({SITUACAOINFLUENCIA.RECLAMADA, SITUACAOINFLUENCIA.RECLAMADA}, {situacaoLocal(), situacaoNaCentral()})
         Assert.True(controller.RemoveAreaInfluenciaEReclamacaoResidenciaEE(1001, 14, cand))
-        Assert.Equal({0, 0}, {CInt(situacaoLocal()), CInt(situacaoNaCentral())})
+        Assert.Equal({SITUACAOINFLUENCIA.NAO, SITUACAOINFLUENCIA.NAO}, {situacaoLocal(), situacaoNaCentral()})
         ' The other school's line is left alone.
-        Assert.Equal(0, CInt(cand.LinhasCandidatura.Single(Function(l) l.CodigoEscola = 1002).SitInfluenciaMoradaResidenciaEncEduc))
+        Assert.Equal(SITUACAOINFLUENCIA.NAO, cand.LinhasCandidatura.Single(Function(l) l.CodigoEscola = 1002).SitInfluenciaMoradaResidenciaEncEduc)
     End Sub
 
     <Fact>

@@ -3,7 +3,7 @@
 ' filled with a colour derived from its number (the same number gives the same colour).
 Namespace InovarAlunos.EmbeddedResources
 
-    ''' <summary>The icons the program names. Editar (edit) is the number the program also passes as 32.</summary>
+    ''' <summary>The icons the program names: Editar, the edit icon.</summary>
     Public Enum MyResourcesIcons
         Editar = 32
     End Enum
