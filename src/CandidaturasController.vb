@@ -45,7 +45,7 @@ Public Class CandidaturasController
     Property numerosDeIdentificacao As List(Of String)
     Public Function getCandidaturasComparador(_codigoAnoCurricular As Integer, _codigoEscola As Integer, _codigoCurso As Integer) As List(Of InovarSisoDal.CentralCandidaturas.CandidaturaLinha)
         If SharedFunctions.CentralNaoConfigurada Then Return New List(Of InovarSisoDal.CentralCandidaturas.CandidaturaLinha)
-        Dim strCompleto = SharedFunctions.GetUrlCentral & "/" & String.Format("api/Comparador/DaCandidaturas/{0}/{1}/{2}/{3}/{4}", SharedFunctions.GetCodAgrupamento.ToString, SharedFunctions.GetAnoLetivoCentral.ToString, _codigoAnoCurricular, _codigoEscola, _codigoCurso)
+        Dim strCompleto = SharedFunctions.GetUrlCentral & "/" & String.Format("api/Comparador/DaCandidaturas/{0}/{1}/{2}/{3}/{4}", SharedFunctions.GetCodAgrupamento, SharedFunctions.GetAnoLetivoCentral, _codigoAnoCurricular, _codigoEscola, _codigoCurso)
         Dim _objwsClient As RestClient = New RestClient(strCompleto)
         Dim _objRQ As RestRequest = New RestRequest(Method.[GET])
         _objRQ.AddCentralHeaders()
@@ -123,7 +123,7 @@ Public Class CandidaturasController
                                                         " join " & SQL.GetBdName([Shared].BdItem.Ident) & ".dbo." & DALIDENT.Tables.IdentAluno & " on " & DALENSINOBASICO.Matricula.Columns.Fk_Aluno & " = " & DALIDENT.IdentAluno.Columns.Pk_IdentAluno &
                                                         " join " & SQL.GetBdName([Shared].BdItem.Ident) & ".dbo." & DALIDENT.Tables.EscolasAgrupamento & " on " & DALENSINOBASICO.Tables.Turma & "." & DALENSINOBASICO.Turma.Columns.Fk_Escola & " = " & DALIDENT.EscolasAgrupamento.Columns.Pk_EscolaAgrupamento &
                                                         " where ((substring(isnull(" & DALIDENT.IdentAluno.Columns.OutroDocIdent &
-                                                        ", ''), 1, 8) in (" & numerosParaFiltrar.ToCsv & ")) or (isnull(" & DALIDENT.IdentAluno.Columns.OutroDocIdent & ", '') in (" & outrosNumerosParaFiltrar.ToCsv & "))) and " & DALENSINOBASICO.Turma.Columns.AnoLectivo & " = " & CStr(SharedFunctions.GetAnoLetivoCentral() - 1) & "  and " & DALENSINOBASICO.Matricula.Columns.Fk_SituacaoDaMatricula & " IN (1, 6, 8) order by " & DALENSINOBASICO.Matricula.Columns.DataMatricula & " desc")
+                                                        ", ''), 1, 8) in (" & numerosParaFiltrar.ToCsv & ")) or (isnull(" & DALIDENT.IdentAluno.Columns.OutroDocIdent & ", '') in (" & outrosNumerosParaFiltrar.ToCsv & "))) and " & DALENSINOBASICO.Turma.Columns.AnoLectivo & " = " & (SharedFunctions.GetAnoLetivoCentral() - 1) & "  and " & DALENSINOBASICO.Matricula.Columns.Fk_SituacaoDaMatricula & " IN (1, 6, 8) order by " & DALENSINOBASICO.Matricula.Columns.DataMatricula & " desc")
         For Each _corrente In data
             ' Keep the central process number before it is overwritten below, because the
             ' comparison further down needs the original value.
@@ -477,7 +477,7 @@ Public Class CandidaturasController
                 Dim matches = From escola In listaEscolas Where escola.Cod_Escola = linha.CodigoEscola
                 ' Schools missing from the list are shown as "Escola <code>" instead of a blank
                 ' name.
-                Dim vaziaComLixo As New Escolas_Misi With {.Cod_Escola = linha.CodigoEscola, .Nome = "Escola " & linha.CodigoEscola.ToString}
+                Dim vaziaComLixo As New Escolas_Misi With {.Cod_Escola = linha.CodigoEscola, .Nome = "Escola " & linha.CodigoEscola}
                 linha.NomeEscola = matches.DefaultIfEmpty(vaziaComLixo).FirstOrDefault.Nome
             Next
         Next

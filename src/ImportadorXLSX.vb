@@ -309,12 +309,12 @@ Public Class ImportadorXLSX
             Dim escola5 As Escola
 
             ''se o codigo for 0, é porque o ficheiro não tem código de escola público associada
-            If CInteger(codEscola1) > 0 Then
+            If codEscola1 > 0 Then
                 ' Every chosen school is recorded for UpdateSchools, even when the choice is later
                 ' filtered out by year or the whole application is skipped as unchanged. The same
                 ' school can be added many times.
                 listaDeEscolas.Add(New CentralCandidaturasService.School With {.codigo = codEscola1, .nome = nomeEscola1})
-                escola1 = New Escola With {.Ordem = 1, .CodigoEscolaGEPE = CInteger(codEscola1), .NomeEscola = nomeEscola1, .TemIrmaos = temIrmaos1 = "Sim", .InfoIrmao = infoIrmao1, .ModalidadeEnsino = ModalidadeEnsino1, .TipoCurso = tipoCurso1, .Curso = curso1, .AnoTipoGrau = anoTipoGrau1, .RegimeEnsino = regimeEnsino1, .DisciplinasOpcao = strDisciplinas1, .NivelEnsino = nivelEnsino1}
+                escola1 = New Escola With {.Ordem = 1, .CodigoEscolaGEPE = codEscola1, .NomeEscola = nomeEscola1, .TemIrmaos = temIrmaos1 = "Sim", .InfoIrmao = infoIrmao1, .ModalidadeEnsino = ModalidadeEnsino1, .TipoCurso = tipoCurso1, .Curso = curso1, .AnoTipoGrau = anoTipoGrau1, .RegimeEnsino = regimeEnsino1, .DisciplinasOpcao = strDisciplinas1, .NivelEnsino = nivelEnsino1}
                 ' Professional course years 1 to 3 become 10 to 12 before hashing, so the line
                 ' hash and the curricular-year lookup both see the rewritten value.
                 If ModalidadeEnsino1 = "Cursos Profissionais" Then
@@ -325,9 +325,9 @@ Public Class ImportadorXLSX
                 listaDeEscolhas.Add(escola1)
 
             End If
-            If CInteger(codEscola2) > 0 Then
+            If codEscola2 > 0 Then
                 listaDeEscolas.Add(New CentralCandidaturasService.School With {.codigo = codEscola2, .nome = nomeEscola2})
-                escola2 = New Escola With {.Ordem = 2, .CodigoEscolaGEPE = CInteger(codEscola2), .NomeEscola = nomeEscola2, .TemIrmaos = temIrmaos2 = "Sim", .InfoIrmao = infoIrmao2, .ModalidadeEnsino = ModalidadeEnsino2, .TipoCurso = tipoCurso2, .Curso = curso2, .AnoTipoGrau = anoTipoGrau2, .RegimeEnsino = regimeEnsino2, .DisciplinasOpcao = strDisciplinas2, .NivelEnsino = nivelEnsino2}
+                escola2 = New Escola With {.Ordem = 2, .CodigoEscolaGEPE = codEscola2, .NomeEscola = nomeEscola2, .TemIrmaos = temIrmaos2 = "Sim", .InfoIrmao = infoIrmao2, .ModalidadeEnsino = ModalidadeEnsino2, .TipoCurso = tipoCurso2, .Curso = curso2, .AnoTipoGrau = anoTipoGrau2, .RegimeEnsino = regimeEnsino2, .DisciplinasOpcao = strDisciplinas2, .NivelEnsino = nivelEnsino2}
                 If ModalidadeEnsino2 = "Cursos Profissionais" Then
                     If anoTipoGrau2 = "1" Then escola2.AnoTipoGrau = "10"
                     If anoTipoGrau2 = "2" Then escola2.AnoTipoGrau = "11"
@@ -336,9 +336,9 @@ Public Class ImportadorXLSX
                 listaDeEscolhas.Add(escola2)
 
             End If
-            If CInteger(codEscola3) > 0 Then
+            If codEscola3 > 0 Then
                 listaDeEscolas.Add(New CentralCandidaturasService.School With {.codigo = codEscola3, .nome = nomeEscola3})
-                escola3 = New Escola With {.Ordem = 3, .CodigoEscolaGEPE = CInteger(codEscola3), .NomeEscola = nomeEscola3, .TemIrmaos = temIrmaos3 = "Sim", .InfoIrmao = infoIrmao3, .ModalidadeEnsino = ModalidadeEnsino3, .TipoCurso = tipoCurso3, .Curso = curso3, .AnoTipoGrau = anoTipoGrau3, .RegimeEnsino = regimeEnsino3, .DisciplinasOpcao = strDisciplinas3, .NivelEnsino = nivelEnsino3}
+                escola3 = New Escola With {.Ordem = 3, .CodigoEscolaGEPE = codEscola3, .NomeEscola = nomeEscola3, .TemIrmaos = temIrmaos3 = "Sim", .InfoIrmao = infoIrmao3, .ModalidadeEnsino = ModalidadeEnsino3, .TipoCurso = tipoCurso3, .Curso = curso3, .AnoTipoGrau = anoTipoGrau3, .RegimeEnsino = regimeEnsino3, .DisciplinasOpcao = strDisciplinas3, .NivelEnsino = nivelEnsino3}
                 If ModalidadeEnsino3 = "Cursos Profissionais" Then
                     If anoTipoGrau3 = "1" Then escola3.AnoTipoGrau = "10"
                     If anoTipoGrau3 = "2" Then escola3.AnoTipoGrau = "11"
@@ -347,9 +347,9 @@ Public Class ImportadorXLSX
                 listaDeEscolhas.Add(escola3)
 
             End If
-            If CInteger(codEscola4) > 0 Then
+            If codEscola4 > 0 Then
                 listaDeEscolas.Add(New CentralCandidaturasService.School With {.codigo = codEscola4, .nome = nomeEscola4})
-                escola4 = New Escola With {.Ordem = 4, .CodigoEscolaGEPE = CInteger(codEscola4), .NomeEscola = nomeEscola4, .TemIrmaos = temIrmaos4 = "Sim", .InfoIrmao = infoIrmao4, .ModalidadeEnsino = ModalidadeEnsino4, .TipoCurso = tipoCurso4, .Curso = curso4, .AnoTipoGrau = anoTipoGrau4, .RegimeEnsino = regimeEnsino4, .DisciplinasOpcao = strDisciplinas4, .NivelEnsino = nivelEnsino4}
+                escola4 = New Escola With {.Ordem = 4, .CodigoEscolaGEPE = codEscola4, .NomeEscola = nomeEscola4, .TemIrmaos = temIrmaos4 = "Sim", .InfoIrmao = infoIrmao4, .ModalidadeEnsino = ModalidadeEnsino4, .TipoCurso = tipoCurso4, .Curso = curso4, .AnoTipoGrau = anoTipoGrau4, .RegimeEnsino = regimeEnsino4, .DisciplinasOpcao = strDisciplinas4, .NivelEnsino = nivelEnsino4}
                 If ModalidadeEnsino4 = "Cursos Profissionais" Then
                     If anoTipoGrau4 = "1" Then escola4.AnoTipoGrau = "10"
                     If anoTipoGrau4 = "2" Then escola4.AnoTipoGrau = "11"
@@ -358,9 +358,9 @@ Public Class ImportadorXLSX
                 listaDeEscolhas.Add(escola4)
 
             End If
-            If CInteger(codEscola5) > 0 Then
+            If codEscola5 > 0 Then
                 listaDeEscolas.Add(New CentralCandidaturasService.School With {.codigo = codEscola5, .nome = nomeEscola5})
-                escola5 = New Escola With {.Ordem = 5, .CodigoEscolaGEPE = CInteger(codEscola5), .NomeEscola = nomeEscola5, .TemIrmaos = temIrmaos5 = "Sim", .InfoIrmao = infoIrmao5, .ModalidadeEnsino = ModalidadeEnsino5, .TipoCurso = tipoCurso5, .Curso = curso5, .AnoTipoGrau = anoTipoGrau5, .RegimeEnsino = regimeEnsino5, .DisciplinasOpcao = strDisciplinas5, .NivelEnsino = nivelEnsino5}
+                escola5 = New Escola With {.Ordem = 5, .CodigoEscolaGEPE = codEscola5, .NomeEscola = nomeEscola5, .TemIrmaos = temIrmaos5 = "Sim", .InfoIrmao = infoIrmao5, .ModalidadeEnsino = ModalidadeEnsino5, .TipoCurso = tipoCurso5, .Curso = curso5, .AnoTipoGrau = anoTipoGrau5, .RegimeEnsino = regimeEnsino5, .DisciplinasOpcao = strDisciplinas5, .NivelEnsino = nivelEnsino5}
                 If ModalidadeEnsino5 = "Cursos Profissionais" Then
                     If anoTipoGrau5 = "1" Then escola5.AnoTipoGrau = "10"
                     If anoTipoGrau5 = "2" Then escola5.AnoTipoGrau = "11"

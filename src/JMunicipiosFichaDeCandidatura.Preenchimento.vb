@@ -57,7 +57,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
         If candidatura.LinhasCandidatura.Any Then
             ' Whether editing is allowed depends on the highest curricular year among the lines.
             ' With no lines, CentralPermiteEdicao keeps the value it had before.
-            CentralPermiteEdicao = SharedFunctions.CentralPermiteEdicao(candidatura.LinhasCandidatura.Max(Function(ep) CInt(ep.AnoCurricular)))
+            CentralPermiteEdicao = SharedFunctions.CentralPermiteEdicao(candidatura.LinhasCandidatura.Max(Function(ep) ep.AnoCurricular))
         End If
 
         btnGuardar.Enabled = CentralPermiteEdicao
@@ -200,7 +200,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 
         If String.IsNullOrEmpty(candidatura.IdMatriculaDoPortal) = False Then
             lblIDMatricula.Visible = True : txtIDMatricula.Visible = True
-            txtIDMatricula.Text = candidatura.IdMatriculaDoPortal.ToString()
+            txtIDMatricula.Text = candidatura.IdMatriculaDoPortal
         End If
 
         txtDocIndAluno.Text = candidatura.NumeroDeIdentificacao

@@ -414,7 +414,7 @@ Public Class MunicipiosCentralMatriculas
             list.AddRange(cand.Disciplinas.StripAccents.ToUpper.Split(" "c))
         ' The portal id is added whole, without splitting or accent stripping.
         If Not String.IsNullOrEmpty(cand.OriginalObject.IdMatriculaDoPortal) Then _
-            list.Add(cand.OriginalObject.IdMatriculaDoPortal.ToString())
+            list.Add(cand.OriginalObject.IdMatriculaDoPortal)
         Return list
     End Function
 

@@ -153,7 +153,7 @@ Public Module UiExtensions
 
             ' The children are copied to a list first, because disposing them and clearing the
             ' collection would otherwise change the collection being enumerated.
-            Dim controls As List(Of Gizmox.WebGUI.Forms.Control) = control.Controls.Cast(Of Control).Select(Function(c) c).ToList
+            Dim controls As List(Of Gizmox.WebGUI.Forms.Control) = control.Controls.Cast(Of Control).ToList
             For Each Childcontrol In controls
                 Dim tabControl = TryCast(Childcontrol, TabControl)
                 If tabControl IsNot Nothing Then
