@@ -61,14 +61,12 @@ Public Class AlunosQueContinuamController
 
         ' Process numbers count only when positive and the application id starts with "CI". Name
         ' plus birth date is the fallback.
-        Dim dc = candidaturas.
+        Return candidaturas.
         Where(Function(x) If(BIs.Contains(GetId(x.NumeroDeIdentificacao)) OrElse
                                (procs.Contains(x.Processo) AndAlso x.Processo > 0 AndAlso
                                 x.NumeroDeIdentificacao.ToUpper.StartsWith("CI")),
                                 True,
                                 If(nomeMais_Nasc.Contains(x.NomeAluno.Trim.ToUpper.StripAccents() & "#" & x.DataNascimento.ToSqlDate), True, False))).ToList
-
-        Return dc
     End Function
 
     ''' <summary>

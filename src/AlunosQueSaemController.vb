@@ -88,8 +88,7 @@ Public Class AlunosQueSaemController
         request.AddHeader("apikey", GetApiKeyCentral().ToString())
         request.AddHeader("codigoagrupamento", GetCodAgrupamento().ToString())
         request.AddHeader("codigomunicipio", GetCodMunicipio().ToString())
-        Dim candOut = clientCh.Execute(Of List(Of CandidaturaCab))(request)
-        Dim cand = candOut.Data
+        Dim cand = clientCh.Execute(Of List(Of CandidaturaCab))(request).Data
 
 
         ' A failed or unreadable reply leaves Data as Nothing. It is treated as no applications,

@@ -81,8 +81,7 @@ Public Class CandidaturasInterMunicipaisController
         CandidaturasParaFora = New List(Of CandidaturasInterMunicipais)
         CandidaturasDeFora = New List(Of CandidaturasInterMunicipais)
 
-        For Each candidaturaCab In Candidaturas
-            Dim candidatura = candidaturaCab
+        For Each candidatura In Candidaturas
 
             'Linhas de candidaturas de uma escola fora do municipio
             Dim linhasExtraMunicipais = candidatura.LinhasCandidatura.FindAll(Function(x) x.CodigoMunicipio <> Me.CodigoMunicipio)

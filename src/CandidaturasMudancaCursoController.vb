@@ -194,9 +194,7 @@ Public Class CandidaturasMudancaCursoController
             End If
         Next
 
-        Dim msgDetalheExportacao = "Candidaturas enviadas com sucesso : " & candidaturasSucesso
-
-        Dim msg = msgDetalheExportacao
+        Dim msg = "Candidaturas enviadas com sucesso : " & candidaturasSucesso
 
         If listaErros <> "" Then
             Dim builder As New System.Text.StringBuilder

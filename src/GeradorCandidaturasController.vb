@@ -86,7 +86,6 @@ Public Class GeradorCandidaturasController
             End If
         Next
         Dim msg As String = "Candidaturas enviadas com sucesso : " & cod
-        Dim temp = msg
         ' The separator block is added only when there is at least one rejection.
         If logExclusoes <> "" Then
             LogDeAvisosExportação.AppendLine("")
@@ -98,8 +97,8 @@ Public Class GeradorCandidaturasController
             LogDeAvisosExportação.AppendLine("")
             LogDeAvisosExportação.AppendLine(logExclusoes)
         End If
-        temp += LogDeAvisosExportação.ToString()
-        Return temp
+        msg += LogDeAvisosExportação.ToString()
+        Return msg
     End Function
 
 #Region "Log"

@@ -72,8 +72,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 				ctrl.Enabled = False
 			Next
 
-			Dim codAgrupamento = SharedFunctions.GetCodAgrupamento()
-			If codAgrupamento = 1105158 Then
+			If SharedFunctions.GetCodAgrupamento() = 1105158 Then
 				cmbAgrupamento.Enabled = True
 				cmbEscola.Enabled = True
 			End If

@@ -942,8 +942,7 @@ Public Module UiExtensions
 
         Dim lip As ListViewPanelItem = TryCast(item, ListViewPanelItem)
         If lip Is Nothing Then Return Nothing
-        Dim aux = TryCast(lip.Panel, T)
-        Return aux
+        Return TryCast(lip.Panel, T)
 
     End Function
 
@@ -1332,8 +1331,7 @@ Public Module UiExtensions
         ' Matches on __EVENTTARGET, then passes __EVENTARGUMENT to the action.
         If UiExtensions.GetPostBackEventTarget(page) <> postBackSource Then Exit Sub
         If work Is Nothing Then Exit Sub
-        Dim eventArg = UiExtensions.GetPostBackEventArgument(page)
-        work.Invoke(eventArg)
+        work.Invoke(UiExtensions.GetPostBackEventArgument(page))
     End Sub
     <Extension()> _
     Public Function GetPostBackEventArgument(ByVal page As System.Web.UI.Page) As String
@@ -1450,8 +1448,7 @@ Public Module UiExtensions
 
         For Each i As ListViewItem In lv.Items
             ' Even indexes are white and odd indexes light grey.
-            Dim color As Color = If(i.Index Mod 2 = 0, Color.White, Color.FromArgb(240, 240, 240))
-            i.BackColor = color
+            i.BackColor = If(i.Index Mod 2 = 0, Color.White, Color.FromArgb(240, 240, 240))
             i.ForeColor = Color.DimGray
             i.Font = New Font(lv.Font, FontStyle.Regular)
         Next
