@@ -31,9 +31,9 @@ Public Class MenuCM
 
     Private controllerFicheiros As FicheirosCandidaturaController
     ''' <summary>
-    ''' A ideia aqui era evitar todos os refreshes que o FateWeb faz aos objectos servidos contra cada form, 
+    ''' A ideia aqui era evitar todos os refreshes que o Visual WebGUI faz aos objectos servidos contra cada form, 
     ''' uma vez que este objecto é usado como um browser, multiplos objectos podem ser carregados sem PostBacks ao server
-    ''' Isso não é assim, apesar de tudo obriga a toda a rotina de reloader no FateWeb sempre que se reverte ao Forms reais.
+    ''' Isso não é assim, apesar de tudo obriga a toda a rotina de reloader no Visual WebGUI sempre que se reverte ao Forms reais.
     ''' </summary>
     Private needRefresh As Boolean = True
     ''' <summary>
