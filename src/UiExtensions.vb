@@ -317,10 +317,10 @@ Public Module UiExtensions
 
 
     <Extension()> _
-    Public Sub AddRange(ByVal row As DataRowCollection, ByVal cell As List(Of Object()))
-        For Each r As Object() In cell
+    Public Sub AddRange(ByVal rows As DataRowCollection, ByVal values As List(Of Object()))
+        For Each r As Object() In values
             ' Each array is one row's values, in column order.
-            row.Add(r)
+            rows.Add(r)
         Next
     End Sub
 
@@ -435,24 +435,24 @@ Public Module UiExtensions
     End Function
 
     <Extension()> _
-    Public Function IsBetween(ByVal int As Integer, ByVal min As Integer, ByVal max As Integer) As Boolean
+    Public Function IsBetween(ByVal value As Integer, ByVal min As Integer, ByVal max As Integer) As Boolean
         ' Both bounds are inclusive in every overload: 5 lies between 1 and 5.
-        Return If(int < min OrElse int > max, False, True)
+        Return If(value < min OrElse value > max, False, True)
     End Function
 
     <Extension()> _
-    Public Function IsBetween(ByVal int As Double, ByVal min As Double, ByVal max As Double) As Boolean
-        Return If(int >= min AndAlso int <= max, True, False)
+    Public Function IsBetween(ByVal value As Double, ByVal min As Double, ByVal max As Double) As Boolean
+        Return If(value >= min AndAlso value <= max, True, False)
     End Function
 
     <Extension()> _
-    Public Function IsBetween(ByVal int As Long, ByVal min As Long, ByVal max As Long) As Boolean
-        Return If(int < min OrElse int > max, False, True)
+    Public Function IsBetween(ByVal value As Long, ByVal min As Long, ByVal max As Long) As Boolean
+        Return If(value < min OrElse value > max, False, True)
     End Function
 
     <Extension()> _
-    Public Function IsBetween(ByVal int As DateTime, ByVal min As DateTime, ByVal max As DateTime) As Boolean
-        Return If(int < min OrElse int > max, False, True)
+    Public Function IsBetween(ByVal value As DateTime, ByVal min As DateTime, ByVal max As DateTime) As Boolean
+        Return If(value < min OrElse value > max, False, True)
     End Function
 
     <Extension()> _
@@ -597,14 +597,14 @@ Public Module UiExtensions
 
     <Extension()> _
     Public Function IsEmpty(ByVal masked As MaskedTextBox) As Boolean
-        Dim char_ As String = masked.Text
+        Dim text As String = masked.Text
         For Each o As Char In masked.Mask
             ' Every character that appears anywhere in the mask is removed from the text,
             ' including typed characters that happen to equal a mask character. A fully typed
             ' "00/00/0000" under the mask "00/00/0000" therefore counts as empty.
-            char_ = Replace(char_, o.ToString, "")
+            text = Replace(text, o.ToString, "")
         Next
-        Return Trim(char_) = ""
+        Return Trim(text) = ""
     End Function
 
     ''' <summary>
@@ -628,9 +628,9 @@ Public Module UiExtensions
 
     <Extension()> _
     Public Function LastDisplayedRowIndex(ByVal dgv As DataGridView) As Integer
-        Dim rowCount As Integer = (dgv.Rows.Count - 1)
-        Dim currPageFirstRow As Integer = ((dgv.ItemsPerPage - 1) * dgv.CurrentPage)
-        Return {rowCount, currPageFirstRow}.Min
+        Dim lastRowIndex As Integer = (dgv.Rows.Count - 1)
+        Dim currPageLastRow As Integer = ((dgv.ItemsPerPage - 1) * dgv.CurrentPage)
+        Return {lastRowIndex, currPageLastRow}.Min
     End Function
 
     <Extension()> _
@@ -647,7 +647,7 @@ Public Module UiExtensions
         grid.Columns.Clear()
         grid.Clear()
         ' Every column gets an equal share of the width: 600 pixels over 4 columns gives 150 each.
-        Dim AllColumns As Double = grid.Width / dt.Columns.Count
+        Dim columnWidth As Double = grid.Width / dt.Columns.Count
         For Each dcol As DataColumn In dt.Columns
             Dim col As New DataGridViewTextBoxColumn()
             col.AutoSizeMode = DataGridViewAutoSizeColumnMode.NotSet
@@ -660,7 +660,7 @@ Public Module UiExtensions
             col.Resizable = DataGridViewTriState.False
             col.SortMode = DataGridViewColumnSortMode.NotSortable
             col.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-            col.Width = AllColumns
+            col.Width = columnWidth
             grid.Columns.Add(col)
         Next
         grid.Update()
@@ -674,8 +674,8 @@ Public Module UiExtensions
 
         ' The call returns at once. A background thread hides the control, not disables it, for
         ' timeout milliseconds (5000 by default), then shows it again.
-        Dim eval As New Thread(AddressOf DisableItAWhile_Run)
-        eval.Start(New Object() {ctrl, timeout})
+        Dim hideThread As New Thread(AddressOf DisableItAWhile_Run)
+        hideThread.Start(New Object() {ctrl, timeout})
 
     End Sub
 
@@ -1383,8 +1383,8 @@ Public Module UiExtensions
     Public Sub ShowToast(ByRef ctrl As Control, ByVal message As String)
         ctrl.Text = message
         ctrl.Visible = True
-        Dim eval As New Thread(AddressOf HideToast)
-        eval.Start(ctrl)
+        Dim hideThread As New Thread(AddressOf HideToast)
+        hideThread.Start(ctrl)
     End Sub
 
     Private Sub HideToast(ByVal ctrl As Control)
@@ -1405,9 +1405,9 @@ Public Module UiExtensions
     'http://stackoverflow.com/a/217367
     <Extension()> _
     Public Sub Merge(Of Tkey, TValue)(ByRef item1 As Dictionary(Of Tkey, TValue), ByVal item2 As Dictionary(Of Tkey, TValue))
-        For Each role In item2
+        For Each kv In item2
             ' item2 wins on duplicate keys.
-            item1(role.Key) = role.Value
+            item1(kv.Key) = kv.Value
         Next
     End Sub
 
