@@ -36,7 +36,7 @@ Public Class GeradorCandidaturasController
     ''' PBar may be Nothing; every progress call is guarded. Order: read the files, send them, send
     ''' the log, send the header updates, then build the summary text.
     ''' </summary>
-    Public Function ProcessarEEnviarCandidaturasXLSX(PBar As ProgrBar, caminhos As String) As String
+    Public Function ProcessarEEnviarCandidaturasXLSX(PBar As ProgrBar, caminho As String) As String
 
         If PBar IsNot Nothing Then
             PBar.SetMinMaxProgressBar(1, 2)
@@ -47,7 +47,7 @@ Public Class GeradorCandidaturasController
         End If
         ' Replaces the whole import list, so anything added to it earlier is dropped.
         CandidaturasParaImportar = New ImportadorXLSX() _
-            .LoadCandidaturas(caminhos, AnoCurricular)
+            .LoadCandidaturas(caminho, AnoCurricular)
 
         Dim resultadoExportacao = CentralCandidaturasService.EnviaCandidaturasV2(CodigoMunicipio, CodigoAgrupamento, CandidaturasParaImportar, AnoLetivo, UserName, PBar)
 
@@ -76,16 +76,16 @@ Public Class GeradorCandidaturasController
     Private Function TrataResultadoExportacao(resultadoExportacao As Dictionary(Of String, String)) As String
         If resultadoExportacao.Count = 0 Then Return "Não existem candidaturas a enviar."
         Dim logExclusoes As String = ""
-        Dim cod As Integer = 0
+        Dim enviadasComSucesso As Integer = 0
         Dim LogDeAvisosExportação As New System.Text.StringBuilder()
         For Each c In resultadoExportacao
             If c.Value.Trim.ToLower.Contains("sucesso") OrElse c.Value.Trim.ToLower.Contains("gravadas") Then
-                cod += 1
+                enviadasComSucesso += 1
             Else
                 logExclusoes += c.Key & " - " & c.Value & vbNewLine
             End If
         Next
-        Dim msg As String = "Candidaturas enviadas com sucesso : " & cod
+        Dim msg As String = "Candidaturas enviadas com sucesso : " & enviadasComSucesso
         ' The separator block is added only when there is at least one rejection.
         If logExclusoes <> "" Then
             LogDeAvisosExportação.AppendLine("")
@@ -114,14 +114,14 @@ Public Class GeradorCandidaturasController
         End If
         ' First throws when AnoCurricular has no entry in AnosCurricularesV2. Item2 is the year
         ' label passed to the log.
-        Dim cod = InovarSisoDal.CentralCandidaturas.Listas.AnosCurricularesV2().Where(Function(x) x.Item1 = Me.AnoCurricular).First().Item2
-        EnviaLog(msgLog, Me.AnoCurricular, cod)
+        Dim descricaoAnoCurricular = InovarSisoDal.CentralCandidaturas.Listas.AnosCurricularesV2().Where(Function(x) x.Item1 = Me.AnoCurricular).First().Item2
+        EnviaLog(msgLog, Me.AnoCurricular, descricaoAnoCurricular)
     End Sub
 
     ''' <summary>
     ''' The integer is the curricular year code and the string is its label, in that order.
     ''' </summary>
-    Private Sub EnviaLog(msgLog As String, codAnoCurricular As Integer, anoCurricular As String)
+    Private Sub EnviaLog(msgLog As String, codAnoCurricular As Integer, descricaoAnoCurricular As String)
         Dim log As New LogCandidaturas()
         log.CodigoAgrupamento = Me.CodigoAgrupamento
         log.CodigoMunicipio = Me.CodigoMunicipio
@@ -129,7 +129,7 @@ Public Class GeradorCandidaturasController
         log.LoginInovar = Me.UserName
         log.AnoLetivo = CStr(Me.AnoLetivo)
         log.Tipo = 1
-        log.AnoCurricular = anoCurricular
+        log.AnoCurricular = descricaoAnoCurricular
         log.CodAnoCurricular = codAnoCurricular
         CentralCandidaturasService.EnviaCandidaturas(CodigoMunicipio, AnoLetivo, CodigoAgrupamento, log, "/api/candidaturas/RecebeLog", Me.UserName)
     End Sub
@@ -161,8 +161,8 @@ Public Class GeradorCandidaturasController
     Private Sub TrataCandidaturasDoPortal()
         Dim apagarDoFicheiro As New List(Of String)
         Dim candidaturasDoPortalNoSistema As List(Of CandidaturaCab) = Me.CandidaturasNoSistema.Where(Function(x) x.ImportadaDoPortal).ToList()
-        Dim nomesRelevantesDoSistema As String() = (From x In candidaturasDoPortalNoSistema Select x.NumeroDeIdentificacao).[Distinct]().ToArray()
-        Dim candidaturasDoFicheiro As List(Of CandidaturaCab) = Me.CandidaturasParaImportar.Where(Function(x) x.NumeroDeIdentificacao.IsIn(nomesRelevantesDoSistema)).ToList()
+        Dim identificacoesRelevantesDoSistema As String() = (From x In candidaturasDoPortalNoSistema Select x.NumeroDeIdentificacao).[Distinct]().ToArray()
+        Dim candidaturasDoFicheiro As List(Of CandidaturaCab) = Me.CandidaturasParaImportar.Where(Function(x) x.NumeroDeIdentificacao.IsIn(identificacoesRelevantesDoSistema)).ToList()
         For Each candidatura In candidaturasDoFicheiro
 
             Dim temp = candidaturasDoPortalNoSistema.Find(Function(c) c.NumeroDeIdentificacao = candidatura.NumeroDeIdentificacao)
@@ -185,32 +185,32 @@ Public Class GeradorCandidaturasController
     ''' controller's.
     ''' </summary>
     Private Sub GeraCabecalho(novaCandidatura As CandidaturaCab, candidaturaNoSistema As CandidaturaCab)
-        Dim An = New DadosDoCabecalho
-        An.AnoLetivo = candidaturaNoSistema.AnoLetivo
-        An.CodigoEscola = novaCandidatura.CodigoEscolaAnoAnterior
-        An.CodigoMunicipio = candidaturaNoSistema.CodigoMunicipio
-        An.NumeroDeIdentificacao = candidaturaNoSistema.NumeroDeIdentificacao
-        An.DataNascimento = novaCandidatura.DataNascimento
-        An.NEECEI = candidaturaNoSistema.NeeCei
-        An.ReduzTurma = candidaturaNoSistema.NeeReduzTurma
-        An.PaisMenoresEEstudantes = candidaturaNoSistema.PaisEstudantesMenores
-        An.Repetente = candidaturaNoSistema.Repetente
-        An.ExcluidaDaSeriacao = candidaturaNoSistema.ExcluidaDaSeriacao
-        An.JustificacaoDaExclusao = candidaturaNoSistema.JustificacaoDaExclusao
-        An.Proveniencia = novaCandidatura.Proveniencia
-        An.CodigoAgrupamento = novaCandidatura.CodigoAgrupamentoAnoAnterior
-        An.CodigoAgrupamentoMISIEnvio = Me.CodigoAgrupamento
-        An.MoradaAlunos = novaCandidatura.MoaradaAluno
-        An.codPostalAluno = novaCandidatura.CodigoPostalAluno
-        An.LocalidadeAluno = novaCandidatura.LocalidadeAluno
+        Dim dadosCabecalho = New DadosDoCabecalho
+        dadosCabecalho.AnoLetivo = candidaturaNoSistema.AnoLetivo
+        dadosCabecalho.CodigoEscola = novaCandidatura.CodigoEscolaAnoAnterior
+        dadosCabecalho.CodigoMunicipio = candidaturaNoSistema.CodigoMunicipio
+        dadosCabecalho.NumeroDeIdentificacao = candidaturaNoSistema.NumeroDeIdentificacao
+        dadosCabecalho.DataNascimento = novaCandidatura.DataNascimento
+        dadosCabecalho.NEECEI = candidaturaNoSistema.NeeCei
+        dadosCabecalho.ReduzTurma = candidaturaNoSistema.NeeReduzTurma
+        dadosCabecalho.PaisMenoresEEstudantes = candidaturaNoSistema.PaisEstudantesMenores
+        dadosCabecalho.Repetente = candidaturaNoSistema.Repetente
+        dadosCabecalho.ExcluidaDaSeriacao = candidaturaNoSistema.ExcluidaDaSeriacao
+        dadosCabecalho.JustificacaoDaExclusao = candidaturaNoSistema.JustificacaoDaExclusao
+        dadosCabecalho.Proveniencia = novaCandidatura.Proveniencia
+        dadosCabecalho.CodigoAgrupamento = novaCandidatura.CodigoAgrupamentoAnoAnterior
+        dadosCabecalho.CodigoAgrupamentoMISIEnvio = Me.CodigoAgrupamento
+        dadosCabecalho.MoradaAlunos = novaCandidatura.MoaradaAluno
+        dadosCabecalho.codPostalAluno = novaCandidatura.CodigoPostalAluno
+        dadosCabecalho.LocalidadeAluno = novaCandidatura.LocalidadeAluno
 
-        An.MoradaTrabalhoEncEdu = novaCandidatura.MoaradaTrabalhoEncEduc
-        An.codPostalTrabalhoEncEdu = novaCandidatura.CodigoPostalTrabalhoEncEduc
-        An.LocalidadeTrabalhoEncEdu = novaCandidatura.LocalidadeTrabalhoEncEduc
-        An.MoradaEncEdu = novaCandidatura.MoaradaResidenciaEncEduc
-        An.codPostalMoradaEncEdu = novaCandidatura.CodigoPostalResidenciaEncEduc
-        An.LocalidadeMoradaEncEdu = novaCandidatura.LocalidadeResidenciaEncEduc
-        Me.DadosCandidaturasAAtualizar.Add(An)
+        dadosCabecalho.MoradaTrabalhoEncEdu = novaCandidatura.MoaradaTrabalhoEncEduc
+        dadosCabecalho.codPostalTrabalhoEncEdu = novaCandidatura.CodigoPostalTrabalhoEncEduc
+        dadosCabecalho.LocalidadeTrabalhoEncEdu = novaCandidatura.LocalidadeTrabalhoEncEduc
+        dadosCabecalho.MoradaEncEdu = novaCandidatura.MoaradaResidenciaEncEduc
+        dadosCabecalho.codPostalMoradaEncEdu = novaCandidatura.CodigoPostalResidenciaEncEduc
+        dadosCabecalho.LocalidadeMoradaEncEdu = novaCandidatura.LocalidadeResidenciaEncEduc
+        Me.DadosCandidaturasAAtualizar.Add(dadosCabecalho)
     End Sub
 
     ''' <summary>

@@ -81,13 +81,13 @@ Public Class ImportadorXLSX
 
         Dim lDocIdent As New List(Of Tuple(Of String, String, Integer, Integer))
 
-        Dim hashesDasMatriculas As New List(Of String)
+        Dim idsMatricula As New List(Of String)
 
         For Each dr As DataRow In dt.Rows 'Todos os alunos
 
             ' Collects every N Processo, empty ones included, so stored hashes can be fetched in
             ' one call.
-            hashesDasMatriculas.Add(dr.Try("N Processo"))
+            idsMatricula.Add(dr.Try("N Processo"))
             ' These previous-school fields from the sheet are used only when the pupil has no
             ' current-year process.
             lDocIdent.Add(New Tuple(Of String, String, Integer, Integer)(dr.Try("Nr de Documento"), dr.Try("Nome Escola Sit Anterior"), CInteger(dr.Try("Codigo Escola Misi Sit Anterior")), CInteger(dr.Try("Codigo Agrup Misi Sit Anterior"))))
@@ -98,7 +98,7 @@ Public Class ImportadorXLSX
         lDocIdent.RemoveAll(Function(x) String.IsNullOrEmpty(x.Item1))
 
         ' Stored hashes are fetched once, before the loop, for every process number in the sheet.
-        Dim listaHashesAtuais = CentralCandidaturasService.GetHashes(hashesDasMatriculas)
+        Dim listaHashesAtuais = CentralCandidaturasService.GetHashes(idsMatricula)
 
         Dim arrayAnosCurriculares As New Dictionary(Of String, Integer)
 
@@ -120,7 +120,7 @@ Public Class ImportadorXLSX
 
             If String.IsNullOrEmpty(idMatricula) Then Continue For
 
-            Dim estadoAtualMatricula = dr.Try("Matricula fora de prazo")
+            Dim matriculaForaDePrazo = dr.Try("Matricula fora de prazo")
 
             Dim EstadoAtual As String = dr.Try("Estado Atual da Matricula")
             ' Deleted applications are removed and skipped before any other check. The comparison
@@ -131,7 +131,7 @@ Public Class ImportadorXLSX
             End If
 
             ''Criar uma candidatura.
-            Dim fk_TipoRelacao As String = dr.Try("Tipo Relacao")
+            Dim tipoRelacao As String = dr.Try("Tipo Relacao")
 
             Dim nomeEE As String = dr.Try("Nome Completo EE")
 
@@ -380,7 +380,7 @@ Public Class ImportadorXLSX
             ' the school choices are not in it, so a change to those alone leaves currentHash
             ' unchanged. Field order matters: reordering changes every hash and forces a full
             ' reimport.
-            Dim InfoMatriculaAInserir As List(Of String) = {idMatricula, estadoAtualMatricula, fk_TipoRelacao, nomeEE, moradaResidenciaEE, codPostalresidenciaEE, LocalidadeResidenciaEE, MoradaEmpregoEE, codPostalEmpregoEE,
+            Dim InfoMatriculaAInserir As List(Of String) = {idMatricula, matriculaForaDePrazo, tipoRelacao, nomeEE, moradaResidenciaEE, codPostalresidenciaEE, LocalidadeResidenciaEE, MoradaEmpregoEE, codPostalEmpregoEE,
                                                                LocalidadeEmpregoEE, nomeAluno, numDocIdent, dataNascimento, moradaAluno, codPostalAluno, LocalidadeAluno, abonoFamilia,
                                                                paisEstudantesMenores, alunoNEE, alunoPEI}.ToList()
             Dim textoAInserirParaHash As String = InfoMatriculaAInserir.ToCsv()
@@ -438,7 +438,7 @@ Public Class ImportadorXLSX
             CandidaturaEConc.CandidaturaHash = currentHash
             ' Any value other than exactly "Não", including an empty cell, marks the application
             ' as late.
-            CandidaturaEConc.CandidaturaTardia = (estadoAtualMatricula <> "Não")
+            CandidaturaEConc.CandidaturaTardia = (matriculaForaDePrazo <> "Não")
 
             ' Previous records are matched on the raw document number, without the type prefix. If
             ' there are several, the first is used.
@@ -502,7 +502,7 @@ Public Class ImportadorXLSX
             ' Applies only to guardians who are neither father nor mother. Addresses are compared
             ' with all spaces removed, and the flag is set when the returned value is below 0.75.
             ' For parents the flag keeps its default.
-            If Not fk_TipoRelacao.IsIn("Pai", "Mãe") Then
+            If Not tipoRelacao.IsIn("Pai", "Mãe") Then
                 ''verificar se a morada do EE não é a mesma que a morada do aluno
 
                 Dim safeEEmorada As String = CandidaturaEConc.MoaradaResidenciaEncEduc.Trim().Replace(" ", "")
@@ -546,13 +546,13 @@ Public Class ImportadorXLSX
             For Each escolha In listaDeEscolhas
 
                 Dim escolaLinhaAIncluir = CandidaturaEConc.LinhasCandidatura.FirstOrDefault(Function(e) e.OrdemPreferencia = escolha.Ordem)
-                ' JA_EXISTE is True only when no line with this preference order existed and a new
+                ' linhaNova is True only when no line with this preference order existed and a new
                 ' one was created. Only then is the line added at the end of the loop; an existing
                 ' line is updated in place.
-                Dim JA_EXISTE = False
+                Dim linhaNova = False
                 If escolaLinhaAIncluir Is Nothing Then
                     escolaLinhaAIncluir = New CandidaturaLinha
-                    JA_EXISTE = True
+                    linhaNova = True
                 End If
 
 
@@ -654,7 +654,7 @@ Public Class ImportadorXLSX
 
                 End If
 
-                If JA_EXISTE Then
+                If linhaNova Then
                     CandidaturaEConc.LinhasCandidatura.Add(escolaLinhaAIncluir)
                 End If
 
