@@ -40,7 +40,7 @@ Public Class AlunosQueSaemController
     Public Function GetAlunosQueSaem(idAno As Integer) As List(Of AlunoQueSai)
         Dim lAlunosQueSaem As New List(Of AlunoQueSai)
         Dim dtAlunos As DataTable
-        Dim nifs As DataRow() = Nothing
+        Dim matriculasDosAlunos As DataRow() = Nothing
         Dim escolas As List(Of Integer)
 
         dtAlunos = DTAlunosDoNivel(idAno)
@@ -58,19 +58,19 @@ Public Class AlunosQueSaemController
 
         Dim clientCh As New RestClient(GetUrlCentral())
         Dim request As New RestRequest("api/candidaturas/GetAlunosParaFora/", [Method].POST)
-        Dim dicTipoTipoNif As New Dictionary(Of Int32, String)
+        Dim prefixoPorTipoDoc As New Dictionary(Of Int32, String)
 
         'Cartão de cidadao
-        dicTipoTipoNif(1) = "BI "
+        prefixoPorTipoDoc(1) = "BI "
 
         'Passaporte
-        dicTipoTipoNif(3) = "PA "
+        prefixoPorTipoDoc(3) = "PA "
 
         'Autorização Residencia
-        dicTipoTipoNif(4) = "AR "
+        prefixoPorTipoDoc(4) = "AR "
 
         'Cartão de Cidadão com Nif
-        dicTipoTipoNif(5) = "CC "
+        prefixoPorTipoDoc(5) = "CC "
 
 
         Dim objCh As New ObjPost With {.anoLetivo = GetAnoLetivoCentral(), .codigoAgrupamento = GetCodAgrupamento(), .anoCurricular = idAno, .lNifs = New List(Of String)}
@@ -78,9 +78,9 @@ Public Class AlunosQueSaemController
             ' Types 1 and 5 send the prefix plus the first 8 characters, e.g. "BI " & "12345678".
             ' Other types send the full value, with no prefix if the type has no entry.
             If item.Id_TipoDocIdent.IsIn({1, 5}) Then
-                objCh.lNifs.Add(dicTipoTipoNif(item.Id_TipoDocIdent) & item.OutroDocIdent)
+                objCh.lNifs.Add(prefixoPorTipoDoc(item.Id_TipoDocIdent) & item.OutroDocIdent)
             Else
-                objCh.lNifs.Add(dicTipoTipoNif.Try(item.Id_TipoDocIdent, "") & item.OutroDocIdentX)
+                objCh.lNifs.Add(prefixoPorTipoDoc.Try(item.Id_TipoDocIdent, "") & item.OutroDocIdentX)
             End If
         Next
 
@@ -110,12 +110,12 @@ Public Class AlunosQueSaemController
             Return lAlunosQueSaem
         End If
 
-        nifs = dtAlunos.Select(Matricula.Columns.Fk_Aluno & " IN (" & lIdsAlunos.ToCsv() & ")")
-        escolas = nifs.Distinct(Turma.Columns.Fk_Escola)
+        matriculasDosAlunos = dtAlunos.Select(Matricula.Columns.Fk_Aluno & " IN (" & lIdsAlunos.ToCsv() & ")")
+        escolas = matriculasDosAlunos.Distinct(Turma.Columns.Fk_Escola)
         Dim dicEscola As Dictionary(Of Int32, String) = (New EscolasAgrupamentoCollection()).Where(EscolasAgrupamento.Columns.Pk_EscolaAgrupamento, SubSonic.Comparison.In, escolas).Load.ToDictionary(Function(x) x.Pk_EscolaAgrupamento, Function(f) f.NomeEscola)
 
         ' One entry is added per enrolment row of a matched student.
-        For Each rowAluno In nifs
+        For Each rowAluno In matriculasDosAlunos
             Dim idAluno As Int32 = rowAluno.Try(Matricula.Columns.Fk_Aluno, 0)
             Dim idAnoPro As Int32 = rowAluno.Try(Turma.Columns.Fk_Ano, 0)
             Dim designacao As String = rowAluno.Try(Turma.Columns.Designacao)

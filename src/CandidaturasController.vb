@@ -157,8 +157,8 @@ Public Class CandidaturasController
                 ' A single first-year line for the same school as last year that is not yet
                 ' validated is validated automatically, both at the central service and locally.
                 ' The local lines are marked validated whatever MarcaCandidatura returns.
-                Dim aMudanca = _corrente.LinhasCandidatura.Count = 1 AndAlso _corrente.LinhasCandidatura.FirstOrDefault.AnoCurricular = 1 AndAlso _corrente.CodigoEscolaAnoAnterior = _corrente.LinhasCandidatura.FirstOrDefault.CodigoEscola AndAlso Not _corrente.LinhasCandidatura.FirstOrDefault.Validada
-                If aMudanca Then
+                Dim validaAutomaticamente = _corrente.LinhasCandidatura.Count = 1 AndAlso _corrente.LinhasCandidatura.FirstOrDefault.AnoCurricular = 1 AndAlso _corrente.CodigoEscolaAnoAnterior = _corrente.LinhasCandidatura.FirstOrDefault.CodigoEscola AndAlso Not _corrente.LinhasCandidatura.FirstOrDefault.Validada
+                If validaAutomaticamente Then
                     MarcaCandidatura(_corrente.Id, True)
                     _corrente.LinhasCandidatura.ForEach(Sub(x) x.Validada = True)
                 End If
@@ -270,7 +270,7 @@ Public Class CandidaturasController
         Dim linhasARemover As List(Of Integer) = (From x In candidatura.LinhasCandidatura Where x.CodigoAgrupamento = codigoAgrupamento AndAlso x.CodigoEscola <> codigoEscolaParaArea AndAlso x.AnoCurricular = idAno AndAlso x.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.INFLUENTE Select x.CodigoEscola).ToList()
         Dim sucesso As Boolean = True
         For Each x In linhasARemover
-            If Not RemoveAreaInfluenciaResidenciaEReclamacaoTrabalhoEE(x, idAno, candidatura) Then sucesso = False
+            If Not RemoveAreaInfluenciaEReclamacaoTrabalhoEE(x, idAno, candidatura) Then sucesso = False
         Next
         If Not sucesso Then Return False
         Return SetAreaInfluenciaTrabalhoEE(codigoEscolaParaArea, idAno, candidatura)
@@ -424,7 +424,7 @@ Public Class CandidaturasController
             Return False
         End If
     End Function
-    Function RemoveAreaInfluenciaResidenciaEReclamacaoTrabalhoEE(codigoEscola As Integer, idAno As Integer, ByRef candidatura As CandidaturaCab) As Boolean
+    Function RemoveAreaInfluenciaEReclamacaoTrabalhoEE(codigoEscola As Integer, idAno As Integer, ByRef candidatura As CandidaturaCab) As Boolean
         Dim strURL = "/api/reclamacao/RemoveAreaInfluenciaEReclamacaoTrabalhoEE"
         If EnviaPedidoAreaInfluencia(strURL, codigoEscola, candidatura.NumeroDeIdentificacao, candidatura.AnoLetivo, idAno) Then
             candidatura.LinhasCandidatura.ForEach(Sub(x)
@@ -477,8 +477,8 @@ Public Class CandidaturasController
                 Dim matches = From escola In listaEscolas Where escola.Cod_Escola = linha.CodigoEscola
                 ' Schools missing from the list are shown as "Escola <code>" instead of a blank
                 ' name.
-                Dim vaziaComLixo As New Escolas_Misi With {.Cod_Escola = linha.CodigoEscola, .Nome = "Escola " & linha.CodigoEscola}
-                linha.NomeEscola = matches.DefaultIfEmpty(vaziaComLixo).FirstOrDefault.Nome
+                Dim escolaDesconhecida As New Escolas_Misi With {.Cod_Escola = linha.CodigoEscola, .Nome = "Escola " & linha.CodigoEscola}
+                linha.NomeEscola = matches.DefaultIfEmpty(escolaDesconhecida).FirstOrDefault.Nome
             Next
         Next
     End Sub

@@ -34,10 +34,10 @@ Public Class CandidaturasMudancaCursoController
         If dtoMatriculaTurma Is Nothing Then Return New ResultadoOperacao(False, "Aluno sem matrícula no ano letivo " & AnoLetivo.ToString & "/" & (AnoLetivo + 1).ToString)
 
         Dim dtoAluno As InovarServices.EnsinoBasico.MatriculaService.MatriculaAlunoCurso = New InovarServices.EnsinoBasico.MatriculaService().GetAlunoCurso(dtoMatriculaTurma.Pk_Matricula)
-        Dim cursoDestino As New Curso(dtoAluno.fkCurso)
+        Dim cursoFrequentado As New Curso(dtoAluno.fkCurso)
 
         ' Kept so AtribuirCursoEEnviar can refuse an application for the course already attended.
-        CodigoInternoCurso = cursoDestino.Codigo_Interno
+        CodigoInternoCurso = cursoFrequentado.Codigo_Interno
         'mapear para as candidaturas
         Candidatura = New InovarSisoDal.CentralCandidaturas.CandidaturaCab()
         Candidatura.CodigoMunicipio = CodigoMunicipio
@@ -110,7 +110,7 @@ Public Class CandidaturasMudancaCursoController
         Return New ResultadoOperacao(True, "")
     End Function
 
-    Public Function AtribuirCursoEEnviar(codigoCurso As Integer, nomeCurso As String, disciplinas As List(Of String), codigoEscolas As Integer) As ResultadoOperacao
+    Public Function AtribuirCursoEEnviar(codigoCurso As Integer, nomeCurso As String, disciplinas As List(Of String), codigoEscola As Integer) As ResultadoOperacao
 
         ' Clearing first means a repeated call sends only the latest course.
         Candidatura.LinhasCandidatura.Clear()
@@ -126,7 +126,7 @@ Public Class CandidaturasMudancaCursoController
         linha.AnoCurricular = 14 'Antes do inicio escolar
         linha.AnoLetivo = Candidatura.AnoLetivo
         linha.CodigoAgrupamento = Candidatura.CodigoAgrupamentoAnoAnterior
-        linha.CodigoEscola = codigoEscolas
+        linha.CodigoEscola = codigoEscola
         linha.CodigoMunicipio = CodigoMunicipio
         linha.DisciplinasDesejadas = disciplinas
         linha.NomeCurso = nomeCurso

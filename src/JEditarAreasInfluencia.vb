@@ -60,7 +60,7 @@ Public Class JEditarAreasInfluencia
         sucesso = Aplica(linha.SitInfluenciaMoradaTrabalhoEncEduc, cmbTrabalhoEE,
                          Function() controller.SetAreaDeInfluenciaTrabalhoEERemoveInfluenciaDoAgrupamento(escola, ano, agrupamento, candidatura),
                          Function() controller.ReclamaAreaInfluenciaTrabalhoEE(escola, ano, candidatura),
-                         Function() controller.RemoveAreaInfluenciaResidenciaEReclamacaoTrabalhoEE(escola, ano, candidatura)) AndAlso sucesso
+                         Function() controller.RemoveAreaInfluenciaEReclamacaoTrabalhoEE(escola, ano, candidatura)) AndAlso sucesso
         sucesso = Aplica(linha.SitInfluenciaMoradaAluno, cmbResidenciaAluno,
                          Function() controller.SetAreaDeInfluenciaResidenciaAlunoRemoveInfluenciaDoAgrupamento(escola, ano, agrupamento, candidatura),
                          Function() controller.ReclamaAreaInfluenciaResidenciaAluno(escola, ano, candidatura),

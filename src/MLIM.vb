@@ -6,16 +6,16 @@
 Public Class MLIM
     Inherits EnsinoBasico.ListaPdf
 
-    Public Sub New(x As CandidaturasInterMunicipaisController)
+    Public Sub New(controller As CandidaturasInterMunicipaisController)
         MyBase.New("Lista de candidatos noutros municípios", SharedFunctions.GetCodAgrupamento(),
                    "Ano letivo " & SharedFunctions.GetAnoLetivoCentral() & "/" & (SharedFunctions.GetAnoLetivoCentral() + 1),
                    {"Nome do aluno", "Encarregado de educação", "N.º de identificação", "Preferência", "Agrupamento", "Município"},
                    {190, 170, 100, 70, 160, 80})
-        AddSeccao("Candidaturas para outros municípios", Linhas(x.CandidaturasParaFora))
-        AddSeccao("Candidaturas de outros municípios", Linhas(x.CandidaturasDeFora))
+        AddSeccao("Candidaturas para outros municípios", Linhas(controller.CandidaturasParaFora))
+        AddSeccao("Candidaturas de outros municípios", Linhas(controller.CandidaturasDeFora))
     End Sub
 
-    Private Shared Function Linhas(l As List(Of CandidaturasInterMunicipais)) As IEnumerable(Of String())
-        Return l.OrderBy(Function(c) c.NomeAluno).Select(Function(c) New String() {c.NomeAluno, c.NomeEncarregado, c.NrsIdetificacao, c.OrdemPreferencia & ".ª", c.AgrupamentoFora, c.MunicipioFora})
+    Private Shared Function Linhas(candidaturas As List(Of CandidaturasInterMunicipais)) As IEnumerable(Of String())
+        Return candidaturas.OrderBy(Function(c) c.NomeAluno).Select(Function(c) New String() {c.NomeAluno, c.NomeEncarregado, c.NrsIdetificacao, c.OrdemPreferencia & ".ª", c.AgrupamentoFora, c.MunicipioFora})
     End Function
 End Class

@@ -33,7 +33,7 @@ Public Class PesquisaIrmaosService
         Return apelidos.Skip(apelidos.Count - 2).Take(2).ToList()
     End Function
 
-    Public Shared Function SearchForStudent(anoLetivo As Integer, codEscola As Integer, apelido As List(Of String), apelidosEE As List(Of String)) As List(Of Irmao)
+    Public Shared Function SearchForStudent(anoLetivo As Integer, codEscola As Integer, apelidosAluno As List(Of String), apelidosEE As List(Of String)) As List(Of Irmao)
         Dim res As DataTable
         Dim idEscola = SQL.Q(BdItem.Ident, $"select PK_EscolaAgrupamento from D_EscolasAgrupamento where CodigoEscolaMISI = {codEscola}").FirstCell(0)
 
@@ -45,9 +45,9 @@ Public Class PesquisaIrmaosService
         Dim likeApelidoAluno As String = "1 = 0"
         Dim likeNomeEE As String = ""
 
-        If apelido.Any() Then
+        If apelidosAluno.Any() Then
             Dim apelidosLike As New List(Of String)
-            For Each item In apelido
+            For Each item In apelidosAluno
                 ' Accents are stripped here and the CI_AI collation ignores case and accents in
                 ' the column, so "Conceição" also matches "conceicao". Single quotes are doubled
                 ' because the value is placed inside a SQL string literal.
@@ -70,10 +70,10 @@ Public Class PesquisaIrmaosService
         Dim likeQuery = ""
         ' Looser pass. The student's name needs to contain only one surname from either list,
         ' which also catches siblings who carry the guardian's surname.
-        If apelidosEE.Any OrElse apelido.Any Then
+        If apelidosEE.Any OrElse apelidosAluno.Any Then
             ' Copies are made so that AddRange does not add the guardian surnames into the
             ' caller's list.
-            Dim apelidosLikeTotais = apelido.DeepClone()
+            Dim apelidosLikeTotais = apelidosAluno.DeepClone()
             apelidosLikeTotais.AddRange(apelidosEE.DeepClone)
             Dim apelidosLike As New List(Of String)
             For Each item In apelidosLikeTotais
@@ -101,9 +101,9 @@ Public Class PesquisaIrmaosService
             ' the same idEscola.
             query = $"select numeroprocesso, pai, mae, i.Nome, ee.nome NomeEE, FK_Ano, PK_Matricula, PK_IdentAluno, d.Designacao Ano, d.NomeAbreviadoParaTurma, M_Turma.Designacao Turma, d.Pk_NomeAnoEscolar  from m_turma  join M_OfertaCurricular on PK_Turma = FK_Turma  join M_OfertaTurno on PK_OfertaCurricular = FK_OfertaCurricular  join M_LinhaMatricula on PK_OfertaTurno = FK_OfertaTurno  join M_Matricula on FK_Matricula = PK_Matricula join {SQL.GetBdName(BdItem.Ident)}.dbo.I_IdentAluno i on FK_Aluno = PK_IdentAluno join {SQL.GetBdName(BdItem.Ident)}.dbo.D_NomeAnoEscolar d on FK_Ano = PK_NomeAnoEscolar left join {SQL.GetBdName(BdItem.Ident)}.dbo.D_EncarregadoEducacao ee on EncarregadoEducacao = PK_EncarregadoEducacao where AnoLectivo = {anoLetivo} and FK_SituacaoMatricula in (1, 8, 6) and M_Turma.FK_EscolaAgrupamento = {idEscola} and ({{0}}) "
 
-            If apelido.Any() Then
+            If apelidosAluno.Any() Then
                 Dim apelidosLike As New List(Of String)
-                For Each item In apelido
+                For Each item In apelidosAluno
                     apelidosLike.Add($" CONVERT(varchar(500), i.Nome) COLLATE Cyrillic_General_CI_AI like '%{item.Trim.StripAccents.Replace("'", "''")}%'")
                 Next
                 likeApelidoAluno = String.Join(" and ", apelidosLike)
@@ -119,8 +119,8 @@ Public Class PesquisaIrmaosService
 
             'Por último, vamos checkar se temos para o nome ou nome ee
             likeQuery = ""
-            If apelidosEE.Any OrElse apelido.Any Then
-                Dim apelidosLikeTotais = apelido.DeepClone()
+            If apelidosEE.Any OrElse apelidosAluno.Any Then
+                Dim apelidosLikeTotais = apelidosAluno.DeepClone()
                 apelidosLikeTotais.AddRange(apelidosEE.DeepClone)
                 Dim apelidosLike As New List(Of String)
                 For Each item In apelidosLikeTotais

@@ -120,8 +120,8 @@ Public Module SharedFunctions
     ''' for the 5th, pre-school for the 1st year); 0 for pre-school, which no level precedes.
     ''' </summary>
     Friend Function NivelAnterior(anoCurricular As Integer) As Integer
-        Dim nivel = Array.FindLastIndex(niveis, Function(n) n <= anoCurricular)
-        Return If(nivel > 0, niveis(nivel - 1), 0)
+        Dim indice = Array.FindLastIndex(niveis, Function(n) n <= anoCurricular)
+        Return If(indice > 0, niveis(indice - 1), 0)
     End Function
 
     ''' <summary>
