@@ -97,7 +97,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 				form.ImportadaDoPortal = candidatura.ImportadaDoPortal
 
 				' variável com a próxima escola para outros casos
-				form.ordemMenor = candidatura.LinhasCandidatura.Where(Function(x) x.CursoProfissional AndAlso x.OrdemPreferencia <> linha.OrdemPreferencia).ToList()
+				form.outrasOpcoesProfissionais = candidatura.LinhasCandidatura.Where(Function(x) x.CursoProfissional AndAlso x.OrdemPreferencia <> linha.OrdemPreferencia).ToList()
 
 				form.PopulateForm(linha, Me.candidatura)
 				AddHandler form.AtualizaDados, AddressOf AtualizaDados

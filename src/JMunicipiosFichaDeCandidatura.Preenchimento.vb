@@ -57,7 +57,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
         If candidatura.LinhasCandidatura.Any Then
             ' Whether editing is allowed depends on the highest curricular year among the lines.
             ' With no lines, CentralPermiteEdicao keeps the value it had before.
-            CentralPermiteEdicao = SharedFunctions.CentralPermiteEdicao(candidatura.LinhasCandidatura.Max(Function(ep) ep.AnoCurricular))
+            CentralPermiteEdicao = SharedFunctions.CentralPermiteEdicao(candidatura.LinhasCandidatura.Max(Function(x) x.AnoCurricular))
         End If
 
         btnGuardar.Enabled = CentralPermiteEdicao
@@ -83,42 +83,42 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 
         Dim anosCurr As List(Of Tuple(Of Integer, String)) = CentralCandidaturasService.AnosCurricularesV2()
 
-        For Each ep In candidatura.LinhasCandidatura.OrderBy(Function(eq) eq.OrdemPreferencia)
+        For Each linha In candidatura.LinhasCandidatura.OrderBy(Function(x) x.OrdemPreferencia)
 
-            Dim anoCurricular = anosCurr.FirstOrDefault(Function(eq) eq.Item1 = ep.AnoCurricular)
+            Dim anoCurricular = anosCurr.FirstOrDefault(Function(a) a.Item1 = linha.AnoCurricular)
 
-            dgEscolas.Rows.Add(ep.OrdemPreferencia, _
-                                ep.NomeEscola.ReduzNomeEscolaMunicipio(SharedFunctions.GetNomeMunicipio),
-                                anoCurricular.Item2 & " / " & ep.NomeCurso.ReduzNomeCursoMunicipio,
-                                ep.Disciplinas,
-                               BoolToPT(ep.FrequentouIpssDaArea),
-                               BoolToPT(ep.TemIrmaosNaEscola),
-                               BoolToPT(ep.SitInfluenciaMoradaResidenciaEncEduc = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
-                               BoolToPT(ep.SitInfluenciaMoradaTrabalhoEncEduc = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
-                               BoolToPT(ep.SitInfluenciaMoradaAluno = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
-                               BoolToPT(ep.ColocadaPorForcaMaior))
+            dgEscolas.Rows.Add(linha.OrdemPreferencia, _
+                                linha.NomeEscola.ReduzNomeEscolaMunicipio(SharedFunctions.GetNomeMunicipio),
+                                anoCurricular.Item2 & " / " & linha.NomeCurso.ReduzNomeCursoMunicipio,
+                                linha.Disciplinas,
+                               BoolToPT(linha.FrequentouIpssDaArea),
+                               BoolToPT(linha.TemIrmaosNaEscola),
+                               BoolToPT(linha.SitInfluenciaMoradaResidenciaEncEduc = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
+                               BoolToPT(linha.SitInfluenciaMoradaTrabalhoEncEduc = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
+                               BoolToPT(linha.SitInfluenciaMoradaAluno = InovarSisoDal.CentralCandidaturas.SITUACAOINFLUENCIA.INFLUENTE),
+                               BoolToPT(linha.ColocadaPorForcaMaior))
 
             ' Only rows from the user's own agrupamento, or every row when that agrupamento is not
             ' in ListaAgrupamentos, get the icon and carry the line in Tag. Other rows have no
             ' Tag.
-            If ep.CodigoAgrupamento = (SharedFunctions.GetCodAgrupamento) OrElse
+            If linha.CodigoAgrupamento = (SharedFunctions.GetCodAgrupamento) OrElse
                Not SharedFunctions.ListaAgrupamentos.Contains(SharedFunctions.GetCodAgrupamento) Then
 
                 dgEscolas.LastRow.Cells(dgtImagem.Index).Value = MyResources.GetIcon(MyResourcesIcons.Editar)
-                dgEscolas.LastRow.Tag = ep
+                dgEscolas.LastRow.Tag = linha
 
             End If
 
-            If ep.CodigoAgrupamento <> (SharedFunctions.GetCodAgrupamento) Then dgEscolas.LastRow.DefaultCellStyle.BackColor = System.Drawing.Color.FromArgb(241, 241, 241)
+            If linha.CodigoAgrupamento <> (SharedFunctions.GetCodAgrupamento) Then dgEscolas.LastRow.DefaultCellStyle.BackColor = System.Drawing.Color.FromArgb(241, 241, 241)
 
-            If ep.InvalidadaPorForcaMaior Then
-                dgEscolas.LastRow.ToolTipText(ep.JustificacaoForcaMaior)
+            If linha.InvalidadaPorForcaMaior Then
+                dgEscolas.LastRow.ToolTipText(linha.JustificacaoForcaMaior)
                 ' This is set after the grey background, so an invalidated line shows pink even
                 ' when it belongs to another agrupamento.
                 dgEscolas.LastRow.DefaultCellStyle.BackColor = System.Drawing.Color.LightPink
             End If
 
-            If ep.ColocadaPorForcaMaior Then dgEscolas.LastRow.Cells(dgtPS.Index).ToolTipText = "Candidato pré-selecionado para esta oferta"
+            If linha.ColocadaPorForcaMaior Then dgEscolas.LastRow.Cells(dgtPS.Index).ToolTipText = "Candidato pré-selecionado para esta oferta"
 
         Next
 
@@ -159,11 +159,11 @@ Partial Public Class JMunicipiosFichaDeCandidatura
     End Sub
 
     Sub PreencheProveniencia()
-        Dim anosCurr As List(Of Tuple(Of Integer, String)) = CentralCandidaturasService.Proveniencia()
+        Dim proveniencias As List(Of Tuple(Of Integer, String)) = CentralCandidaturasService.Proveniencia()
         cmbProveniencia.ValueMember = "Item1"
         cmbProveniencia.DisplayMember = "Item2"
 
-        cmbProveniencia.DataSource = anosCurr
+        cmbProveniencia.DataSource = proveniencias
     End Sub
 
     Sub PreencheDados()
@@ -172,7 +172,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
         Dim textCei As String = "PEI ou apoio CAA"
         ' The PS column shows when any line admits pupils or when no line is pre-selected. When it
         ' is hidden, the options column takes its 25 pixels.
-        dgtPS.Visible = candidatura.LinhasCandidatura.Any(Function(ep) ep.NumeroAlunosAdmissao > 0) Or Not candidatura.LinhasCandidatura.Any(Function(ep) ep.ColocadaPorForcaMaior)
+        dgtPS.Visible = candidatura.LinhasCandidatura.Any(Function(x) x.NumeroAlunosAdmissao > 0) Or Not candidatura.LinhasCandidatura.Any(Function(x) x.ColocadaPorForcaMaior)
         If Not dgtPS.Visible Then dgtOpcoes.Width += 25
 
         ckbCEI.Text = textCei
@@ -240,7 +240,7 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 
         RemoveHandler ckbValidada.CheckedChanged, AddressOf ckbValidada_CheckedChanged
         ' The application counts as validated if any one of its lines is validated.
-        ckbValidada.Checked = candidatura.LinhasCandidatura.Any(Function(eq) eq.Validada)
+        ckbValidada.Checked = candidatura.LinhasCandidatura.Any(Function(x) x.Validada)
         AddHandler ckbValidada.CheckedChanged, AddressOf ckbValidada_CheckedChanged
 
         ' Once a process number is shown, the pupil's identity fields are locked.
@@ -263,11 +263,11 @@ Partial Public Class JMunicipiosFichaDeCandidatura
 
 
         ' The late-application flag only applies when a line is for curricular year 2 or higher.
-        ckbTardia.Visible = candidatura.LinhasCandidatura.Any(Function(eu) eu.AnoCurricular >= 2)
-        CKBPaisMenoresEEstudantes.Visible = candidatura.LinhasCandidatura.Any(Function(ev) ev.EhSuperior)
+        ckbTardia.Visible = candidatura.LinhasCandidatura.Any(Function(x) x.AnoCurricular >= 2)
+        CKBPaisMenoresEEstudantes.Visible = candidatura.LinhasCandidatura.Any(Function(x) x.EhSuperior)
         ' AndAlso binds tighter than Or, so when SessionHelper.Inovar is set the button shows
         ' whatever the lines or the edit permission are.
-        btnAdiarIngresso.Visible = candidatura.LinhasCandidatura.Any(Function(ew) ew.EhSuperior) AndAlso CentralPermiteEdicao Or SessionHelper.Inovar
+        btnAdiarIngresso.Visible = candidatura.LinhasCandidatura.Any(Function(x) x.EhSuperior) AndAlso CentralPermiteEdicao Or SessionHelper.Inovar
     End Sub
 
     ''' <summary>

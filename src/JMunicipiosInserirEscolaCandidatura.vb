@@ -14,7 +14,7 @@ Public Class JMunicipiosInserirEscolaCandidatura
     Public PodeEditar As Boolean = False
     Public ImportadaDoPortal As Boolean = False
     ''' <summary>The application's other lines of vocational courses.</summary>
-    Public ordemMenor As New List(Of CandidaturaLinha)
+    Public outrasOpcoesProfissionais As New List(Of CandidaturaLinha)
 
     Private linha As CandidaturaLinha
     Private candidatura As CandidaturaCab
@@ -39,7 +39,7 @@ Public Class JMunicipiosInserirEscolaCandidatura
         ckbREE.Checked = linha.SitInfluenciaMoradaResidenciaEncEduc = SITUACAOINFLUENCIA.INFLUENTE
         ckbEEE.Checked = linha.SitInfluenciaMoradaTrabalhoEncEduc = SITUACAOINFLUENCIA.INFLUENTE
         ckbRA.Checked = linha.SitInfluenciaMoradaAluno = SITUACAOINFLUENCIA.INFLUENTE
-        If ordemMenor.Any Then lblOutrasOpcoes.Text = "Outras opções de cursos profissionais: " & String.Join(", ", ordemMenor.Select(Function(x) x.OrdemPreferencia))
+        If outrasOpcoesProfissionais.Any Then lblOutrasOpcoes.Text = "Outras opções de cursos profissionais: " & String.Join(", ", outrasOpcoesProfissionais.Select(Function(x) x.OrdemPreferencia))
 
         txtOrdem.Enabled = PodeEditar AndAlso Not ImportadaDoPortal
         cmbEscola.Enabled = PodeEditar AndAlso Not ImportadaDoPortal

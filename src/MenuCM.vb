@@ -107,11 +107,11 @@ Public Class MenuCM
     ''' É chamada aquando da selecção de um novo ano
     ''' </summary>
     Private Sub preencheOfertas(ByVal lOfertas As List(Of Municipio.EscolaECursoParaCombo))
-        Dim codigosDasEscolasDoAgrupamento As IEnumerable(Of String) = NegocioEstatico.GetEscolas(True).[Select](Function(x) x.NomeEscola)
+        Dim nomesDasEscolasDoAgrupamento As IEnumerable(Of String) = NegocioEstatico.GetEscolas(True).[Select](Function(x) x.NomeEscola)
 
         ' Only offers whose Escola equals a NomeEscola from GetEscolas(True) are kept. The list is
         ' changed in place, so the caller's list shrinks too.
-        lOfertas.RemoveAll(Function(x) Not codigosDasEscolasDoAgrupamento.Contains(x.Escola))
+        lOfertas.RemoveAll(Function(x) Not nomesDasEscolasDoAgrupamento.Contains(x.Escola))
         listaOfertas = lOfertas
 
         Dim listaDeOfertasParaCombo As New DataTable
@@ -295,7 +295,7 @@ Public Class MenuCM
         ElseIf cmbOpcoes.SelectedIndex = 5 Then
             ListaIntermunicipais()
         ElseIf cmbOpcoes.SelectedIndex = 6 Then
-            CompradorDeCandidaturas()
+            ComparadorDeCandidaturas()
         ElseIf cmbOpcoes.SelectedIndex = 7 Then
             ChamaMudadorDeEscola()
         ElseIf cmbOpcoes.SelectedIndex = 8 Then
@@ -384,15 +384,15 @@ Public Class MenuCM
 
         ' The report object is kept in a field because PodesImprimir is raised later and
         ' Ficheirolr reads PDF from it. Each new list replaces the previous instance.
-        btnlr = New EnsinoBasico.MLR(l, SharedFunctions.GetCodAgrupamento(), cmbAno.GetItemText(cmbAno.SelectedItem))
-        btnlr.Print(False)
-        AddHandler btnlr.PodesImprimir, AddressOf Ficheirolr
+        listagemRedutores = New EnsinoBasico.MLR(l, SharedFunctions.GetCodAgrupamento(), cmbAno.GetItemText(cmbAno.SelectedItem))
+        listagemRedutores.Print(False)
+        AddHandler listagemRedutores.PodesImprimir, AddressOf Ficheirolr
 
     End Sub
 
 
     Private Sub Ficheirolr()
-        SendFile(btnlr.PDF, "ListaDeCandidatosRedutores" + btnlr.Extensao, btnlr.tipoFicheiro)
+        SendFile(listagemRedutores.PDF, "ListaDeCandidatosRedutores" + listagemRedutores.Extensao, listagemRedutores.tipoFicheiro)
     End Sub
 
     Private Sub ListaCandidatos()
@@ -427,13 +427,13 @@ Public Class MenuCM
             Exit Sub
         End If
 
-        btnLC = New EnsinoBasico.MLC(l, SharedFunctions.GetCodAgrupamento(), cmbAno.GetItemText(cmbAno.SelectedItem), incluirColunaTardia)
-        btnLC.Print(False)
-        AddHandler btnLC.PodesImprimir, AddressOf Ficheirolc
+        listagemCandidatos = New EnsinoBasico.MLC(l, SharedFunctions.GetCodAgrupamento(), cmbAno.GetItemText(cmbAno.SelectedItem), incluirColunaTardia)
+        listagemCandidatos.Print(False)
+        AddHandler listagemCandidatos.PodesImprimir, AddressOf Ficheirolc
     End Sub
 
     Private Sub Ficheirolc()
-        SendFile(btnLC.PDF, "ListaDeCandidatos" + btnLC.Extensao, btnLC.tipoFicheiro)
+        SendFile(listagemCandidatos.PDF, "ListaDeCandidatos" + listagemCandidatos.Extensao, listagemCandidatos.tipoFicheiro)
     End Sub
 
     Private Sub ListaIntermunicipais()
@@ -446,18 +446,18 @@ Public Class MenuCM
                 Exit Sub
             End If
         End If
-        btnIM = New MLIM(x)
-        btnIM.Print(False)
-        AddHandler btnIM.PodesImprimir, AddressOf FicheiroInter
+        listagemIntermunicipais = New MLIM(x)
+        listagemIntermunicipais.Print(False)
+        AddHandler listagemIntermunicipais.PodesImprimir, AddressOf FicheiroInter
 
     End Sub
 
 
     Private Sub FicheiroInter()
-        SendFile(btnIM.PDF, "ListaDeCandidatosNoutrosMunicipios" + btnIM.Extensao, btnIM.tipoFicheiro)
+        SendFile(listagemIntermunicipais.PDF, "ListaDeCandidatosNoutrosMunicipios" + listagemIntermunicipais.Extensao, listagemIntermunicipais.tipoFicheiro)
     End Sub
 
-    Private Sub CompradorDeCandidaturas()
+    Private Sub ComparadorDeCandidaturas()
         Dim f As New JSeleccaoDeCandidaturasComparacao()
         f.Populate(cmbAno.SelectedValue)
         f.ShowDialog()
@@ -473,8 +473,8 @@ Public Class MenuCM
         d.ShowDialog()
     End Sub
 
-    Dim btnlr As EnsinoBasico.MLR
-    Dim btnLC As EnsinoBasico.MLC
-    Dim btnIM As MLIM
+    Dim listagemRedutores As EnsinoBasico.MLR
+    Dim listagemCandidatos As EnsinoBasico.MLC
+    Dim listagemIntermunicipais As MLIM
 
 End Class

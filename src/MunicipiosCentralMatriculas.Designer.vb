@@ -38,7 +38,7 @@ Partial Class MunicipiosCentralMatriculas
         Me.lblAviso = New Gizmox.WebGUI.Forms.Label()
         Me.cmbFiltros = New Gizmox.WebGUI.Forms.ComboBox()
         ckbNaoValidadas = New Gizmox.WebGUI.Forms.CheckBox()
-        CType(Me.dgMatriCulas, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.dgMatriculas, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'ckbNaoValidadas
@@ -204,7 +204,7 @@ Partial Class MunicipiosCentralMatriculas
         Me.CustomStyle = "PopUpMove"
         Me.CustomTemplate = "PopUpMove"
         Me.Size = New System.Drawing.Size(1000, 500)
-        CType(Me.dgMatriCulas, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.dgMatriculas, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub

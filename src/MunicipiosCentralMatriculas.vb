@@ -124,7 +124,7 @@ Public Class MunicipiosCentralMatriculas
     End Function
 
     Private Sub dgMatriculas_CellClick(sender As Object, e As Gizmox.WebGUI.Forms.DataGridViewCellEventArgs) _
-        Handles dgMatriCulas.CellClick
+        Handles dgMatriculas.CellClick
         If e.ColumnIndex = dgtEditar.Index AndAlso e.RowIndex >= 0 Then
             rowIndexEdicao = e.RowIndex
             ' Narrows every loaded application to its lines in this cluster that flag siblings,
@@ -230,7 +230,7 @@ Public Class MunicipiosCentralMatriculas
 
         ' Colours are set in order, so the last matching rule wins: pink for excluded overrides
         ' aquamarine for validated.
-        Dim linhaTabela As Gizmox.WebGUI.Forms.DataGridViewRow = dgMatriCulas.Rows(rowIndexEdicao)
+        Dim linhaTabela As Gizmox.WebGUI.Forms.DataGridViewRow = dgMatriculas.Rows(rowIndexEdicao)
         linhaTabela.DefaultCellStyle.BackColor = Color.White
         If possuiEscolaDeAgrupamento Then linhaTabela.DefaultCellStyle.BackColor = Color.MediumAquamarine
         If _candidatura.ExcluidaDaSeriacao Then linhaTabela.DefaultCellStyle.BackColor = Color.LightPink
@@ -239,12 +239,12 @@ Public Class MunicipiosCentralMatriculas
         ' removed from the grid.
         Select Case CInt(cmbFiltros.SelectedValue)
             Case 1
-                If possuiEscolaDeAgrupamento Then dgMatriCulas.Rows.Remove(linhaTabela)
+                If possuiEscolaDeAgrupamento Then dgMatriculas.Rows.Remove(linhaTabela)
             Case 2
-                If Not _candidatura.NeeCei Then dgMatriCulas.Rows.Remove(linhaTabela)
+                If Not _candidatura.NeeCei Then dgMatriculas.Rows.Remove(linhaTabela)
             Case 3
                 If Not _candidatura.LinhasCandidatura.Any(Function(x) x.CodigoAgrupamento = GetCodAgrupamento() AndAlso x.TemIrmaosNaEscola) Then _
-                    dgMatriCulas.Rows.Remove(linhaTabela)
+                    dgMatriculas.Rows.Remove(linhaTabela)
         End Select
     End Sub
 
@@ -357,25 +357,25 @@ Public Class MunicipiosCentralMatriculas
                     End If
             End Select
 
-            dgMatriCulas.Rows.Add(o.OriginalObject.IdMatriculaDoPortal, o.NomeAluno, o.Processo, o.NumeroIdentificacao,
+            dgMatriculas.Rows.Add(o.OriginalObject.IdMatriculaDoPortal, o.NomeAluno, o.Processo, o.NumeroIdentificacao,
                                   o.NomeEscola, o.NomeCurso.ReduzNomeCursoMunicipio, o.Disciplinas,
                                   MyResources _
                                       .GetIcon(MyResourcesIcons _
                                                    .Editar))
             ' CellClick reads this Tag to find the application behind the row.
-            dgMatriCulas.LastRow.Tag = o
+            dgMatriculas.LastRow.Tag = o
 
             ' Later colours override earlier ones: yellow for manual beats pink for excluded,
             ' which beats aquamarine for validated.
             If o.OriginalObject.LinhasCandidatura.Any(Function(x) x.CodigoAgrupamento = GetCodAgrupamento AndAlso x.Validada) Then _
-                dgMatriCulas.LastRow.DefaultCellStyle.BackColor = Color.MediumAquamarine
+                dgMatriculas.LastRow.DefaultCellStyle.BackColor = Color.MediumAquamarine
 
-            If o.OriginalObject.ExcluidaDaSeriacao Then dgMatriCulas.LastRow.DefaultCellStyle.BackColor = Color.LightPink
-            If o.OriginalObject.CandidaturaManual Then dgMatriCulas.LastRow.DefaultCellStyle.BackColor = Color.Yellow
+            If o.OriginalObject.ExcluidaDaSeriacao Then dgMatriculas.LastRow.DefaultCellStyle.BackColor = Color.LightPink
+            If o.OriginalObject.CandidaturaManual Then dgMatriculas.LastRow.DefaultCellStyle.BackColor = Color.Yellow
         Next
 
         ' Counts only the rows left after every filter.
-        Label6.Text = "N.º de candidatos: " & dgMatriCulas.RowCount
+        Label6.Text = "N.º de candidatos: " & dgMatriculas.RowCount
     End Sub
 
     Public Sub cmbAno_SelectedValueChanged(idAno As Integer, nomeAno As String)
